@@ -44,12 +44,12 @@ Partial Public Class Templates
 
                 Dim filepath As String = GetTemplatePhysicalPath(subdir.Name) & "\Properties.xml"
                 If IO.File.Exists(filepath) Then
-                    Dim objDoc As Xml.XmlDocument
-                    Dim nodeProperties As Xml.XmlNode
+                    Dim objDoc As XmlDocument
+                    Dim nodeProperties As XmlNode
                     Dim category As String
 
                     Try
-                        objDoc = New Xml.XmlDocument
+                        objDoc = New XmlDocument
                         ' With no resolver, external DTDs and entities referenced by a
                         ' template's Properties.xml are not fetched.
                         objDoc.XmlResolver = Nothing
@@ -226,19 +226,19 @@ Partial Public Class Templates
     Private Sub ApplyTemplate(ByVal TemplateName As String)
         Dim ppath = Server.MapPath(ResolveUrl("Templates/" & TemplateName & "/Properties.xml"))
         If IO.File.Exists(ppath) Then
-            Dim objDoc As New Xml.XmlDocument
+            Dim objDoc As New XmlDocument
             objDoc.XmlResolver = Nothing
             objDoc.Load(ppath)
             If objDoc.OuterXml.Contains("Properties") Then
-                Dim nodeProperties As Xml.XmlNode
+                Dim nodeProperties As XmlNode
                 nodeProperties = objDoc.SelectSingleNode("Properties")
                 Dim objSlideController As New SlideController
                 Dim objSliderSettings As SliderSettingsInfo = objSlideController.GetSettings(ModuleId)
                 If Not objSliderSettings Is Nothing Then
                     Dim settings As String = objSliderSettings.Settings
                     If settings.Contains("Settings") Then
-                        Dim objsDoc As New Xml.XmlDocument
-                        Dim nodeSettings As Xml.XmlNode
+                        Dim objsDoc As New XmlDocument
+                        Dim nodeSettings As XmlNode
                         objsDoc.LoadXml(settings)
                         ' The stored settings must already contain each target element,
                         ' because assigning to a missing one throws. With no Try here, an

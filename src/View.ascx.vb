@@ -1069,8 +1069,8 @@ Public Class View
         If mod1.ContainerSrc = "" Then
             mod1.ContainerSrc = Me.PortalSettings.ActiveTab.ContainerSrc
         End If
-        mod1.ContainerSrc = UI.Skins.SkinController.FormatSkinSrc(mod1.ContainerSrc, Me.PortalSettings)
-        mod1.ContainerPath = UI.Skins.SkinController.FormatSkinPath(mod1.ContainerSrc)
+        mod1.ContainerSrc = DotNetNuke.UI.Skins.SkinController.FormatSkinSrc(mod1.ContainerSrc, Me.PortalSettings)
+        mod1.ContainerPath = DotNetNuke.UI.Skins.SkinController.FormatSkinPath(mod1.ContainerSrc)
         Return mod1
     End Function
 
@@ -1089,18 +1089,18 @@ Public Class View
                 Dim SlideInfo As SlideInfo = CType(SlideInfoList(i), SlideInfo)
                 If SlideInfo.Mode = 1 Then
                     For Each iMod As iModule In SlideInfo.iModules
-                        Dim paneToInjectInto As UI.Skins.Pane = Nothing
+                        Dim paneToInjectInto As DotNetNuke.UI.Skins.Pane = Nothing
                         Dim mod1 As ModuleInfo = GetModuleInfo(iMod.ModuleId, iMod.TabId)
                         If Not mod1 Is Nothing Then
                             If mod1.ModuleControl.SupportsPartialRendering Then
                                 Dim ctlPane As Control = FindControl("DreamSlideriMod" & iMod.ModuleId.ToString)
                                 If Not ctlPane Is Nothing Then
-                                    paneToInjectInto = New UI.Skins.Pane(CType(ctlPane, HtmlContainerControl))
+                                    paneToInjectInto = New DotNetNuke.UI.Skins.Pane(CType(ctlPane, HtmlContainerControl))
                                 End If
                             ElseIf mod1.ModuleControl.SupportsPartialRendering = False Then
                                 Dim ctlPane As Control = FindControl("DreamSlideriMod" & iMod.ModuleId.ToString)
                                 If Not ctlPane Is Nothing Then
-                                    paneToInjectInto = New UI.Skins.Pane(CType(ctlPane, HtmlContainerControl))
+                                    paneToInjectInto = New DotNetNuke.UI.Skins.Pane(CType(ctlPane, HtmlContainerControl))
                                 End If
                             End If
                             If Not paneToInjectInto Is Nothing Then

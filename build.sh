@@ -1,0 +1,22 @@
+#!/usr/bin/env bash
+# Builds the stand-in assemblies and the module, then assembles the example site in .site/www:
+# the stand-in site, src/ under DesktopModules/DreamSlider, the assemblies in bin/ and npm scripts.
+set -euo pipefail
+cd "$(dirname "$0")"
+R=$PWD/.site; W=$R/www; M=$W/DesktopModules/DreamSlider
+[ -d node_modules ] || npm install --no-audit --no-fund
+for p in Microsoft.ApplicationBlocks.Data DotNetNuke DotNetNuke.Web; do
+  dotnet build -nologo -v q -c Release "stubs/$p/$p.vbproj" -o stubs/bin
+done
+dotnet build -nologo -v q -c Release src/DotNetNukeModulesDreamSlider.vbproj -o "$R/build"
+mkdir -p "$W/bin" "$M"
+rsync -a --exclude '*.vb' --exclude '*.vbproj' --exclude bin/ --exclude obj/ src/ "$M/"
+rsync -a stubs/site/ "$W/"
+sed -i "s/@DB_PORT@/${DB_PORT:-3307}/" "$W/web.config"
+cp -f "$R"/build/*.dll "$W/bin/"
+# npm packages and script stand-ins
+install -D node_modules/jquery/jquery.min.js "$W/Resources/Shared/Scripts/jquery/jquery.min.js"
+install -D node_modules/swfobject/index.js "$M/Resources/MediaPlayer/swfobject.js"
+[ ! -f stubs/scripts/jquery.poshytip.min.js ] || install -D stubs/scripts/jquery.poshytip.min.js "$M/Resources/Tooltip/js/jquery.poshytip.min.js"
+[ ! -f stubs/scripts/jquery.corner.js ] || install -D stubs/scripts/jquery.corner.js "$M/Resources/Corners/jquery.corner.js"
+echo "site assembled in $W"
