@@ -49,5 +49,6 @@ http {
 }
 NGINX
 nginx -c "$RUN/nginx.conf" -p "$RUN" -g "user $(whoami);"
-for i in $(seq 120); do curl -sf -o /dev/null "http://127.0.0.1:$HTTP_PORT/Login.aspx" && break; sleep 1; done
+# the first page view installs the module on an empty database
+for i in $(seq 120); do [ "$(curl -s -o /dev/null -w '%{http_code}' "http://127.0.0.1:$HTTP_PORT/Default.aspx?tabid=1")" = 200 ] && break; sleep 1; done
 echo "http://127.0.0.1:$HTTP_PORT/Default.aspx?tabid=1"
