@@ -19,4 +19,5 @@ install -D node_modules/jquery/jquery.min.js "$W/Resources/Shared/Scripts/jquery
 install -D node_modules/swfobject/index.js "$M/Resources/MediaPlayer/swfobject.js"
 [ ! -f stubs/scripts/jquery.poshytip.min.js ] || install -D stubs/scripts/jquery.poshytip.min.js "$M/Resources/Tooltip/js/jquery.poshytip.min.js"
 [ ! -f stubs/scripts/jquery.corner.js ] || install -D stubs/scripts/jquery.corner.js "$M/Resources/Corners/jquery.corner.js"
+rsync -a node_modules/jquery-ui-dist/jquery-ui.min.js node_modules/jquery-ui-dist/jquery-ui.min.css node_modules/jquery-ui-dist/images "$M/Resources/jQueryUI/"
 echo "site assembled in $W"

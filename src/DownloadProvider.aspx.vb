@@ -20,7 +20,7 @@ Public Class DownloadProvider
 
             Response.ContentType = "application/octet-stream"
             Response.AddHeader("Content-Disposition", "attachment; filename=" & Filename)
-            Response.WriteFile(strFile)
+            Response.WriteFile(Server.MapPath(strFile))
             Response.End()
 
         End If

@@ -359,7 +359,7 @@ Partial Class TemplateEditor
 
 
     Private Function TranslatePhysicalPath(ByVal sPhysicalPath As String) As String
-        Dim strVirtualRoot As String = HttpContext.Current.Request.PhysicalApplicationPath.TrimEnd(New Char() {"\"c})
+        Dim strVirtualRoot As String = HttpContext.Current.Request.PhysicalApplicationPath.TrimEnd(New Char() {"\"c, "/"c})
         Dim strLinkUrl As String = sPhysicalPath.Replace(strVirtualRoot, String.Empty).Replace(Convert.ToChar(92), Convert.ToChar(47))
         If Not (Me.Page.Request.ApplicationPath = "/") Then
             Return Me.Page.Request.ApplicationPath + strLinkUrl
@@ -435,7 +435,7 @@ Partial Class TemplateEditor
         If objFiles2.Length <> 0 Then
             For Each objFile In objFiles2
                 objRow = table.NewRow
-                FileName = objFile.FullName.Replace(GetTemplatePhysicalPath(TemplateName), "")
+                FileName = objFile.FullName.Replace(IO.Path.GetFullPath(GetTemplatePhysicalPath(TemplateName)), "")
                 FileName = FileName.Remove(0, 1)
 
                 objRow("filename") = FileName
@@ -529,6 +529,8 @@ Partial Class TemplateEditor
             ViewState("Slider_LastEditFileName") = filepath.Text
 
             BindGrid()
+            gridFileManager.EditItemIndex = e.Item.ItemIndex
+            gridFileManager.DataBind()
         End If
     End Sub
 

@@ -77,13 +77,15 @@ Namespace DotNetNuke.Framework
         End Property
     End Class
 
-    ''' <summary>No ASP.NET AJAX script manager on this host: partial rendering is off.</summary>
+    ''' <summary>ASP.NET AJAX: a screen that asks for it gets a script manager (partial rendering off), so ScriptManager startup scripts are written.</summary>
     Public Class AJAX
         Public Shared Function IsInstalled() As Boolean
-            Return False
+            Return True
         End Function
 
         Public Shared Sub RegisterScriptManager()
+            Dim page As Page = TryCast(HttpContext.Current.Handler, Page)
+            If page IsNot Nothing AndAlso page.Form IsNot Nothing AndAlso ScriptManager.GetCurrent(page) Is Nothing Then page.Form.Controls.AddAt(0, New ScriptManager With {.ID = "ScriptManager", .EnablePartialRendering = False})
         End Sub
 
         Public Shared Sub RegisterPostBackControl(ByVal objControl As Control)
