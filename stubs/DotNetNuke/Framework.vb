@@ -160,7 +160,7 @@ Namespace DotNetNuke.Framework
             If jQuery.IsRequested AndAlso Header IsNot Nothing Then
                 Header.Controls.AddAt(0, New LiteralControl("<script type=""text/javascript"" src=""" & ResolveUrl(jQuery.ScriptPath) & """></script>"))
             End If
-            ClientScript.RegisterStartupScript(GetType(CDefault), "pageLoad", "window.setTimeout(function(){if(typeof pageLoad=='function')pageLoad();},0);", True)
+            ClientScript.RegisterStartupScript(GetType(CDefault), "pageLoad", "window.setTimeout(function(){if(typeof pageLoad=='function'&&typeof Sys=='undefined')pageLoad();},0);", True)
         End Sub
     End Class
 
