@@ -5,6 +5,8 @@ Imports MySqlConnector
 Public Class Site
     Public Shared ReadOnly BaseUrl As String = ConfigurationManager.AppSettings("SiteUrl")
     Public Shared ReadOnly MapPath As String = ConfigurationManager.AppSettings("ApplicationMapPath")
+    ' Read once: System.Web's first use in this process swaps the configuration for machine.config's.
+    Private Shared ReadOnly Db As String = ConfigurationManager.ConnectionStrings("SiteSqlServer").ConnectionString
     Public ReadOnly Client As HttpClient
     Public LastUrl As String
 
@@ -68,7 +70,7 @@ Public Class Site
     End Function
 
     Public Shared Function Sql(ByVal text As String, ParamArray values As Object()) As Object
-        Using cn As New MySqlConnection(ConfigurationManager.ConnectionStrings("SiteSqlServer").ConnectionString)
+        Using cn As New MySqlConnection(Db)
             cn.Open()
             Dim cmd As New MySqlCommand(text, cn)
             For i As Integer = 0 To values.Length - 1

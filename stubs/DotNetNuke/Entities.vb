@@ -59,7 +59,7 @@ Namespace DotNetNuke.Entities.Portals
             If ps IsNot Nothing Then Return ps
             Dim p As XElement = HostData.Load()
             Dim home As String = HostData.Str(p, "homeDirectory")
-            ps = New PortalSettings With {.PortalId = HostData.Int(p, "id", 0), .PortalName = HostData.Str(p, "name"), .HomeDirectory = Globals.ApplicationPath & "/" & home, .HomeDirectoryMapPath = Path.Combine(Globals.ApplicationMapPath, home), .CultureCode = HostData.Str(p, "culture"), .DefaultLanguage = HostData.Str(p, "culture")}
+            ps = New PortalSettings With {.PortalId = HostData.Int(p, "id", 0), .PortalName = HostData.Str(p, "name"), .HomeDirectory = Globals.ApplicationPath & "/" & home, .HomeDirectoryMapPath = Path.Combine(Globals.ApplicationMapPath, home), .CultureCode = If(ctx?.Request.QueryString("language"), HostData.Str(p, "culture")), .DefaultLanguage = HostData.Str(p, "culture")}
             Dim tabId As Integer = -1
             If ctx IsNot Nothing Then Integer.TryParse(ctx.Request.QueryString("tabid"), tabId)
             ps.ActiveTab = If(New TabController().GetTab(tabId, ps.PortalId, False), New TabController().GetTabs().FirstOrDefault())

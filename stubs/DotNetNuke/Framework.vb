@@ -119,6 +119,7 @@ Namespace DotNetNuke.Framework
             Dim login As New HyperLink With {.NavigateUrl = "~/Login.aspx?ReturnUrl=" & HttpUtility.UrlEncode(Request.RawUrl), .Text = If(user.UserID = -1, "Login", "Logout " & user.Username), .CssClass = "login"}
             If user.UserID <> -1 Then login.NavigateUrl = "~/Login.aspx?logout=1"
             pane.Controls.Add(login)
+            pane.Controls.Add(New HyperLink With {.NavigateUrl = "~/Search.aspx", .Text = "Search", .CssClass = "search"})
             Title = ps.ActiveTab.TabName
             Dim mid As Integer
             Dim controller As New ModuleController
@@ -149,6 +150,7 @@ Namespace DotNetNuke.Framework
                 For Each a As Entities.Modules.Actions.ModuleAction In actionable.ModuleActions
                     If a.Visible Then box.Controls.Add(New HyperLink With {.NavigateUrl = a.Url, .Text = a.Title, .CssClass = "action", .Target = If(a.NewWindow, "_blank", "")})
                 Next
+                If m.BusinessControllerClass <> "" Then box.Controls.Add(New HyperLink With {.NavigateUrl = "~/Export.aspx?mid=" & m.ModuleID, .Text = "Export/Import", .CssClass = "action"})
             End If
             box.Controls.Add(ctl)
         End Sub
