@@ -113,6 +113,7 @@ Namespace DotNetNuke.Framework
         Protected Overrides Sub OnInit(ByVal e As EventArgs)
             MyBase.OnInit(e)
             Services.Installer.Installer.EnsureInstalled()
+            jQuery.RequestRegistration() ' as DNN 6, every page carries jQuery
             Dim ps = Entities.Portals.PortalController.GetCurrentPortalSettings()
             Dim pane As Control = FindControl("ContentPane")
             Dim user As UserInfo = UserController.GetCurrentUserInfo()

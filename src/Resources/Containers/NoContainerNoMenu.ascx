@@ -1,0 +1,2 @@
+<%@ Control Language="C#" AutoEventWireup="false" %>
+<div id="ContentPane" runat="server"></div>
