@@ -6,6 +6,7 @@ cd "$(dirname "$0")"
 rm -rf .site
 ./build.sh
 dotnet build -nologo -v q -c Release tests/DreamSlider.Tests.vbproj -o tests/bin
+cp tests/App.config tests/bin/DreamSlider.Tests.dll.config
 sed -i -e "s/@DB_PORT@/${DB_PORT:-3307}/" -e "s/@HTTP_PORT@/${HTTP_PORT:-8080}/" -e "s#@SITE@#$PWD/.site/www#" tests/bin/DreamSlider.Tests.dll.config
 ./start.sh
 trap './start.sh stop' EXIT
