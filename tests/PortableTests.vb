@@ -61,12 +61,13 @@ Public Class PortableTests
         Site.ResetModule(3)
         c.AddSettings(3, "<Settings><Template>CS-Borna</Template></Settings>")
         Add(3, "First", content:="nothing")
-        Dim id As Integer = Add(3, "Second", content:="<p>a zebra<b>crossing</b></p>")
+        Dim id As Integer = Add(3, "Second", "de-DE", content:="<p>a zebra<b>crossing</b></p>")
         Dim visitor As New Site()
         Assert.Contains("href=""Search.aspx""", visitor.Get("Default.aspx?tabid=1"))
         Dim results As String = visitor.Post(visitor.Get("Search.aspx"), New Dictionary(Of String, String) From {{"txtSearch", "ZEBRA crossing"}, {"cmdSearch", "Search"}})
         Dim links = Regex.Matches(results, "<a href=""([^""]*SlideID[^""]*)""")
         Assert.Equal(1, links.Count)
-        Assert.Equal("/Default.aspx?tabid=2&amp;SlideID=" & id, links(0).Groups(1).Value)
+        Assert.Equal("/Default.aspx?tabid=2&amp;language=de-DE&amp;SlideID=" & id, links(0).Groups(1).Value)
+        Assert.Contains("active: 2,", visitor.Get(WebUtility.HtmlDecode(links(0).Groups(1).Value)))
     End Sub
 End Class
