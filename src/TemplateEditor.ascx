@@ -20,6 +20,23 @@
     <asp:TextBox ID="txtTemplate" runat="server" TextMode="MultiLine" CssClass="code" />
     <table id="tblTokenHelp" runat="server" class="tokens">
       <tr><th>Token</th><th>Value</th></tr>
+      <tr><td>[CONTAINERID]</td><td>id of the slideshow element</td></tr>
+      <tr><td>[MODULEID]</td><td>module id</td></tr>
+      <tr><td>[SLIDECOUNT]</td><td>number of slides</td></tr>
+      <tr><td>[WIDTH] [HEIGHT]</td><td>slideshow size</td></tr>
+      <tr><td>[SWITCHEVENT]</td><td>event that switches slides</td></tr>
+      <tr><td>[ORIENTATION]</td><td>orientation</td></tr>
+      <tr><td>[SHOWCONTROLLER] [ROUNDCORNERS] [SHOWINTROTEXT] [SHOWTOOLTIP]</td><td>settings (true/false)</td></tr>
+      <tr><td>[IMAGEQUALITY] [RESIZEMODE] [SERVERCACHE] [CLIENTCACHE] [CLIENTCACHEEXPIRATION]</td><td>image settings</td></tr>
+      <tr><td>[IMAGEHANDLERURL]</td><td>image handler address</td></tr>
+      <tr><td>[IF:NAME]...[/IF:NAME]</td><td>kept only when setting NAME is true</td></tr>
+      <tr><td>[SLIDES]...[/SLIDES]</td><td>repeated for each slide, with:</td></tr>
+      <tr><td>[ITEMID] [INDEX]</td><td>slide id, position from 1</td></tr>
+      <tr><td>[SLIDE]</td><td>image with link, modules or media player</td></tr>
+      <tr><td>[IMAGEURL] [IMAGEALT] [THUMBNAILURL] [THUMBNAILALT]</td><td>slide images</td></tr>
+      <tr><td>[LINK] [TITLE] [SUBTITLE] [DESCRIPTION]</td><td>slide texts and link</td></tr>
+      <tr><td>[INTROTEXT]</td><td>intro text box</td></tr>
+      <tr><td>[TOOLTIPCLASS]</td><td>tooltip class</td></tr>
     </table>
   </div>
   <div id="style-dialog" class="dialog" title="style.css">
