@@ -19,4 +19,6 @@ install -D node_modules/jquery/jquery.min.js "$W/Resources/Shared/Scripts/jquery
 install -D node_modules/swfobject/index.js "$M/Resources/MediaPlayer/swfobject.js"
 [ ! -f stubs/scripts/jquery.poshytip.min.js ] || install -D stubs/scripts/jquery.poshytip.min.js "$M/Resources/Tooltip/js/jquery.poshytip.min.js"
 [ ! -f stubs/scripts/jquery.corner.js ] || install -D stubs/scripts/jquery.corner.js "$M/Resources/Corners/jquery.corner.js"
+install -D node_modules/@eastdesire/jscolor/jscolor.min.js "$M/Resources/ColorPicker/jscolor.min.js"
+install -D stubs/scripts/jquery.poshytip.min.js "$M/UI/Controls/LabelControl/jquery.poshytip.min.js"
 echo "site assembled in $W"

@@ -120,7 +120,7 @@ Partial Public Class Configuration
             For Counter = 0 To TooltipNameList.Count - 1
                 ' The comparison is case-insensitive. These two folder names are never offered as
                 ' slider tooltip styles.
-                If Not TooltipNameList(Counter).ToString.ToLower = "default-admin" And Not TooltipNameList(Counter).ToString.ToLower = "template-tip" Then
+                If Not TooltipNameList(Counter).ToString.ToLower = "default-admin" And Not TooltipNameList(Counter).ToString.ToLower = "template-tip" And Not TooltipNameList(Counter).ToString.ToLower = "admin" Then
                     ddlTooltipStyle.Items.Add(TooltipNameList(Counter).ToString)
                 End If
             Next
@@ -1015,7 +1015,7 @@ Partial Public Class Configuration
   
     Protected Sub cmdUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdUpdate.Click
         Try
-            SaveSettings()
+            If Page.IsValid Then SaveSettings()
         Catch ex As Exception
             ProcessModuleLoadException(Me, ex)
         End Try
