@@ -19,4 +19,8 @@ install -D node_modules/jquery/jquery.min.js "$W/Resources/Shared/Scripts/jquery
 install -D node_modules/swfobject/index.js "$M/Resources/MediaPlayer/swfobject.js"
 [ ! -f stubs/scripts/jquery.poshytip.min.js ] || install -D stubs/scripts/jquery.poshytip.min.js "$M/Resources/Tooltip/js/jquery.poshytip.min.js"
 [ ! -f stubs/scripts/jquery.corner.js ] || install -D stubs/scripts/jquery.corner.js "$M/Resources/Corners/jquery.corner.js"
+install -D stubs/scripts/jquery.uploadify.js "$M/Resources/Uploadify/jquery.uploadify.js"
+sed 's/module\.exports=swfobject;//' node_modules/swfobject/index.js > "$M/Resources/Uploadify/swfobject.js"
+install -D stubs/scripts/uploadify.css "$M/Resources/Uploadify/uploadify.css"
+install -D -t "$M/Resources/Jcrop" node_modules/jcrop-0.9.12/js/jquery.Jcrop.min.js node_modules/jcrop-0.9.12/css/jquery.Jcrop.min.css node_modules/jcrop-0.9.12/css/Jcrop.gif
 echo "site assembled in $W"

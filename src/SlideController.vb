@@ -77,7 +77,7 @@ Public Class SlideController
     ''' produced. Element names must match those read by SlideInfo.XmlDeserializer. Values are
     ''' concatenated as they are.
     ''' </summary>
-    Private Function iModuleSerializer(ByVal objSlideInfo As SlideInfo) As String
+    Friend Function iModuleSerializer(ByVal objSlideInfo As SlideInfo) As String
         Dim serializedxml As String = Null.NullString
         If objSlideInfo.iModules.Count > 0 Then
             serializedxml = "<iModules>"

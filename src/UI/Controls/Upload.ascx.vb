@@ -231,7 +231,7 @@ Namespace UI.Controls
         End Function
 
         Public Sub Reload()
-            ScriptManager.RegisterStartupScript(Page, GetType(Page), "LoadVars" + ClientID, "LoadUploadVariables_" + ClientID + "();", True)
+            Page.ClientScript.RegisterStartupScript(GetType(Page), "LoadVars" + ClientID, "LoadUploadVariables_" + ClientID + "();", True)
         End Sub
 
         Public Sub ClearUploadedFileName()
@@ -245,10 +245,10 @@ Namespace UI.Controls
         Protected Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
             Try
                 'Resolve URLs
-                Dim scriptsPath As String = ResolveUrl("../Resources/Uploadify/")
-                Dim flashFile As String = ResolveUrl("../Resources/Uploadify/uploadify.swf")
-                Dim cancelImage As String = ResolveUrl("../Resources/Uploadify/images/cancel.png")
-                Dim uploadHandler As String = ResolveUrl("../Handlers/Upload.ashx")
+                Dim scriptsPath As String = ResolveUrl("../../Resources/Uploadify/")
+                Dim flashFile As String = ResolveUrl("../../Resources/Uploadify/uploadify.swf")
+                Dim cancelImage As String = ResolveUrl("../../Resources/Uploadify/images/cancel.png")
+                Dim uploadHandler As String = ResolveUrl("../../Handlers/Upload.ashx")
 
                 'Register Script
                 If Not IsPostBack Then
@@ -290,11 +290,11 @@ Namespace UI.Controls
                                                      "});" & _
                                                      "}; "
 
-                    ScriptManager.RegisterStartupScript(Page, GetType(Page), "InitLoadVars" + ClientID, initUploadScript, True)
+                    Page.ClientScript.RegisterStartupScript(GetType(Page), "InitLoadVars" + ClientID, initUploadScript, True)
 
                 End If
 
-                Dim FlashLink As String = Utils.GetModuleResource(ResolveUrl("../App_LocalResources/ManageContent.ascx.resx"), "getflashplayer")
+                Dim FlashLink As String = Utils.GetModuleResource(ResolveUrl("../../App_LocalResources/ManageContent.ascx.resx"), "getflashplayer")
                 If String.IsNullOrEmpty(FlashLink) Then
                     FlashLink = "<a href=""http://www.macromedia.com/go/getflashplayer"">Get the Flash Player</a> to see this player."
                 End If
