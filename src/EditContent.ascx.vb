@@ -18,17 +18,21 @@ Partial Public Class EditContent
     Private ItemId As Integer
 
     Private Function Popup(ByVal page As String, ByVal query As String) As String
-        Return "javascript:void(window.open('" & ResolveUrl(page) & "?PortalID=" & PortalId & "&TabID=" & TabId & "&ModuleID=" & ModuleId & query & ",'" & page.Replace(".", "") & "','width=800,height=600,scrollbars=1'))"
+        Return "javascript:void(window.open('" & ResolveUrl(page) & "?PortalID=" & PortalId & "&TabID=" & TabId & "&ModuleID=" & ModuleId & "'+" & query & ",'" & page.Replace(".", "") & "','width=800,height=600,scrollbars=1'))"
     End Function
+
+    Private Sub Picker(ByVal lnk As HyperLink, ByVal txt As TextBox, ByVal fileType As String)
+        lnk.NavigateUrl = Popup("ImagePicker.aspx", "'&FileType=" & fileType & "&opener=" & txt.ClientID & "'")
+    End Sub
 
     Private Sub Page_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         Integer.TryParse(Request.QueryString("ItemId"), ItemId)
         DotNetNuke.Framework.jQuery.RequestRegistration()
-        lnkImage.NavigateUrl = Popup("ImagePicker.aspx", "&FileType=image&opener=" & txtImagePath.ClientID & "'")
-        lnkThumbnail.NavigateUrl = Popup("ImagePicker.aspx", "&FileType=image&opener=" & txtThumbnailPath.ClientID & "'")
-        lnkMedia.NavigateUrl = Popup("ImagePicker.aspx", "&FileType=media&opener=" & MediaURL.ClientID & "'")
-        lnkPreview.NavigateUrl = Popup("ImagePicker.aspx", "&FileType=image&opener=" & MediaPreviewImageURL.ClientID & "'")
-        lnkCrop.NavigateUrl = Popup("ImageCropper.aspx", "&Path=" & PortalSettings.HomeDirectory & "'+encodeURIComponent(document.getElementById('" & txtImagePath.ClientID & "').value)")
+        Picker(lnkImage, txtImagePath, "image")
+        Picker(lnkThumbnail, txtThumbnailPath, "image")
+        Picker(lnkMedia, MediaURL, "media")
+        Picker(lnkPreview, MediaPreviewImageURL, "image")
+        lnkCrop.NavigateUrl = Popup("ImageCropper.aspx", "'&Path=" & PortalSettings.HomeDirectory & "'+encodeURIComponent(document.getElementById('" & txtImagePath.ClientID & "').value)")
         lnkStartDate.NavigateUrl = Calendar.InvokePopupCal(txtStartDate)
         lnkEndDate.NavigateUrl = Calendar.InvokePopupCal(txtEndDate)
         lnkCancel.NavigateUrl = EditUrl("adminctl", "ManageContent", "ControlPanel")
