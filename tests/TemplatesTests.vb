@@ -4,7 +4,7 @@ Imports ICSharpCode.SharpZipLib.Zip
 ''' <summary>The Templates screen and the template editor, through the served pages as the administrator.</summary>
 Public Class TemplatesTests
     Implements IDisposable
-    Private Const List As String = "Default.aspx?tabid=1&ctl=Templates&mid=1"
+    Private Const List As String = "Default.aspx?tabid=1&ctl=ControlPanel&mid=1&adminctl=Templates"
     Private Shared ReadOnly Root As String = Path.Combine(Site.MapPath, "DesktopModules", "DreamSlider", "Templates")
     Private ReadOnly T As String = "ZTest" & Guid.NewGuid().ToString("N").Substring(0, 6)
     Private ReadOnly S As New Site("admin")

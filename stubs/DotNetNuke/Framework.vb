@@ -85,7 +85,7 @@ Namespace DotNetNuke.Framework
 
         Public Shared Sub RegisterScriptManager()
             Dim page As Page = TryCast(HttpContext.Current.Handler, Page)
-            If page IsNot Nothing AndAlso page.Form IsNot Nothing AndAlso ScriptManager.GetCurrent(page) Is Nothing Then page.Form.Controls.AddAt(0, New ScriptManager With {.ID = "ScriptManager", .EnablePartialRendering = False})
+            If page IsNot Nothing AndAlso page.Form IsNot Nothing AndAlso ScriptManager.GetCurrent(page) Is Nothing Then page.Form.Controls.Add(New ScriptManager With {.ID = "ScriptManager", .EnablePartialRendering = False})
         End Sub
 
         Public Shared Sub RegisterPostBackControl(ByVal objControl As Control)
