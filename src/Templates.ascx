@@ -1,7 +1,9 @@
 <%@ Control Language="C#" AutoEventWireup="false" Inherits="DotNetNuke.Modules.DreamSlider.Templates" %>
+<%@ Register TagPrefix="ds" TagName="Label" Src="UI/Controls/LabelControl.ascx" %>
 <asp:Literal ID="ActiveTab" runat="server" />
 <div class="DreamSlider-templates">
   <p>
+    <ds:Label ID="lblCategory" runat="server" />
     <asp:DropDownList ID="ddlCategory" runat="server" AutoPostBack="true" />
     <asp:FileUpload ID="fuImportTemplate" runat="server" />
     <asp:LinkButton ID="lbImportTemplate" runat="server" Text="Import template" />

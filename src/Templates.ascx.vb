@@ -246,6 +246,7 @@ Partial Public Class Templates
                         nodeSettings = objsDoc.SelectSingleNode("Settings")
 
                         nodeSettings.SelectSingleNode("Template").InnerText = TemplateName
+                        If Not nodeSettings.SelectSingleNode("LastWriteTime") Is Nothing Then nodeSettings.SelectSingleNode("LastWriteTime").InnerText = CStr(Utils.ConvertToUnixTimestamp(DateTime.Now))
                         ' The template file uses lowercase "width" and "height", which map
                         ' onto the settings elements "Width" and "Height".
                         If nodeProperties.OuterXml.Contains("width") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("width").InnerText) Then nodeSettings.SelectSingleNode("Width").InnerText = nodeProperties.SelectSingleNode("width").InnerText

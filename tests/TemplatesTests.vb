@@ -121,9 +121,9 @@ Public Class TemplatesTests
     <Fact>
     Public Sub ApplyCopiesTheTemplatePropertiesIntoTheModuleSettings()
         c.DeleteSettings(1)
-        c.AddSettings(1, "<Settings><Template>x</Template><Width>1</Width><Height>1</Height></Settings>")
+        c.AddSettings(1, "<Settings><Template>x</Template><Width>1</Width><Height>1</Height><LastWriteTime>0</LastWriteTime></Settings>")
         Act(S.Get(List), T, "btnApply")
-        Assert.Equal("<Settings><Template>" & T & "</Template><Width>640</Width><Height>300</Height></Settings>", c.GetSettings(1).Settings)
+        Assert.Matches("^<Settings><Template>" & T & "</Template><Width>640</Width><Height>300</Height><LastWriteTime>[1-9]", c.GetSettings(1).Settings)
     End Sub
 
     <Fact>
