@@ -50,7 +50,7 @@ Public Class SettingsTests
             Assert.EndsWith("adminctl=" & ctl, s.LastUrl)
             Assert.Contains("id=""DreamSlider_ControlPanel_" & ctl & "_", shown)
         Next
-        Assert.Contains("id=""DreamSlider_ControlPanel_TemplateEditor_", s.Get(Url & "TemplateEditor"))
+        Assert.Contains("id=""DreamSlider_ControlPanel_TemplateEditor_", s.Get(Url & "TemplateEditor&Template=CS-Borna"))
         s.Post(page, New Dictionary(Of String, String) From {{"__EVENTTARGET", "DreamSlider_ControlPanel$cmdReturn"}})
         Assert.EndsWith("/Default.aspx?tabid=2", s.LastUrl)
     End Sub
