@@ -45,6 +45,7 @@ Namespace DotNetNuke.Services.Exceptions
     Public Module Exceptions
         ''' <summary>Logs the error and shows its message in place of the module.</summary>
         Public Sub ProcessModuleLoadException(ByVal ctrl As Control, ByVal exc As Exception)
+            If TypeOf exc Is Threading.ThreadAbortException Then Return
             LogException(exc)
             If ctrl IsNot Nothing Then ctrl.Controls.Add(New LiteralControl("<div class=""dnnModuleError"">" & HttpUtility.HtmlEncode(exc.Message) & "</div>"))
         End Sub
