@@ -118,7 +118,7 @@ Partial Public Class Configuration
             TooltipFolder = Server.MapPath(ResolveUrl("Resources/Tooltip/Styles"))
             TooltipNameList = DirectoryList(TooltipFolder)
             For Counter = 0 To TooltipNameList.Count - 1
-                ' The comparison is case-insensitive. These two folder names are never offered as
+                ' The comparison is case-insensitive. These folder names are never offered as
                 ' slider tooltip styles.
                 If Not TooltipNameList(Counter).ToString.ToLower = "default-admin" And Not TooltipNameList(Counter).ToString.ToLower = "template-tip" And Not TooltipNameList(Counter).ToString.ToLower = "admin" Then
                     ddlTooltipStyle.Items.Add(TooltipNameList(Counter).ToString)

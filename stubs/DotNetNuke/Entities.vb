@@ -248,12 +248,6 @@ Namespace DotNetNuke.Entities.Modules
             End Get
         End Property
 
-        Public ReadOnly Property TabModuleId As Integer
-            Get
-                Return If(ModuleConfiguration Is Nothing, -1, ModuleConfiguration.TabModuleID)
-            End Get
-        End Property
-
         Public ReadOnly Property PortalId As Integer
             Get
                 Return PortalSettings.PortalId
@@ -310,16 +304,8 @@ Namespace DotNetNuke.Entities.Modules
             Return _nextActionId
         End Function
 
-        Public Function EditUrl() As String
-            Return EditUrl("Edit")
-        End Function
-
         Public Function EditUrl(ByVal ControlKey As String) As String
             Return EditUrl("", "", ControlKey)
-        End Function
-
-        Public Function EditUrl(ByVal KeyName As String, ByVal KeyValue As String) As String
-            Return EditUrl(KeyName, KeyValue, "Edit")
         End Function
 
         Public Function EditUrl(ByVal KeyName As String, ByVal KeyValue As String, ByVal ControlKey As String, ByVal ParamArray AdditionalParameters As String()) As String

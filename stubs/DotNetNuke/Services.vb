@@ -4,8 +4,6 @@ Imports System.Text.RegularExpressions
 
 Namespace DotNetNuke.Services.Localization
     Public Class Localization
-        Public Const LocalResourceDirectory As String = "App_LocalResources"
-
         ''' <summary>Reads the resx for the resource file; a key without a dot is looked up as key.Text.</summary>
         Public Shared Function GetString(ByVal key As String, ByVal ResourceFileRoot As String) As String
             If String.IsNullOrEmpty(key) OrElse String.IsNullOrEmpty(ResourceFileRoot) Then Return ""
@@ -50,14 +48,6 @@ Namespace DotNetNuke.Services.Exceptions
             If ctrl IsNot Nothing Then ctrl.Controls.Add(New LiteralControl("<div class=""dnnModuleError"">" & HttpUtility.HtmlEncode(exc.Message) & "</div>"))
         End Sub
 
-        Public Sub ProcessModuleLoadException(ByVal FriendlyMessage As String, ByVal ctrl As Control, ByVal exc As Exception)
-            ProcessModuleLoadException(ctrl, exc)
-        End Sub
-
-        Public Sub ProcessPageLoadException(ByVal exc As Exception)
-            LogException(exc)
-        End Sub
-
         Public Sub LogException(ByVal exc As Exception)
             Console.Error.WriteLine("DNN exception: " & exc.ToString())
         End Sub
@@ -83,13 +73,5 @@ Namespace DotNetNuke.Services.Search
 
     Public Class SearchItemInfoCollection
         Inherits List(Of SearchItemInfo)
-    End Class
-End Namespace
-
-Namespace DotNetNuke.Services.Cache
-    Public Class DataCache
-        Public Shared Function GetCache(ByVal CacheKey As String) As Object
-            Return HttpRuntime.Cache(CacheKey)
-        End Function
     End Class
 End Namespace

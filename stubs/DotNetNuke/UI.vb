@@ -37,11 +37,6 @@ Namespace DotNetNuke.UI.Skins
     End Class
 End Namespace
 
-Namespace DotNetNuke.UI.Modules
-    Public Class ModuleHost
-    End Class
-End Namespace
-
 Namespace DotNetNuke.UI.UserControls
     ''' <summary>The site's controls/LabelControl.ascx: a label with localized text and help.</summary>
     Public Class LabelControl
