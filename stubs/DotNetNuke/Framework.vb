@@ -121,7 +121,7 @@ Namespace DotNetNuke.Framework
             Dim user As UserInfo = UserController.GetCurrentUserInfo()
             Dim login As New HyperLink With {.NavigateUrl = "~/Login.aspx?ReturnUrl=" & HttpUtility.UrlEncode(Request.RawUrl), .Text = If(user.UserID = -1, "Login", "Logout " & user.Username), .CssClass = "login"}
             If user.UserID <> -1 Then login.NavigateUrl = "~/Login.aspx?logout=1"
-            pane.Controls.Add(login)
+            pane.Controls.Add(login) : pane.Controls.Add(New LiteralControl(" | "))
             pane.Controls.Add(New HyperLink With {.NavigateUrl = "~/Search.aspx", .Text = "Search", .CssClass = "search"})
             Title = ps.ActiveTab.TabName
             Dim mid As Integer
