@@ -19,7 +19,6 @@ Partial Public Class About
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Try
-            Framework.AJAX.RegisterScriptManager()
             lblProductName.Text = Constants.Product_Name
             ' The version comes from the executing assembly, meaning this module's own DLL, so
             ' it changes only when that assembly's version is changed.

@@ -77,7 +77,7 @@ Namespace DotNetNuke.Framework
         End Property
     End Class
 
-    ''' <summary>ASP.NET AJAX: a screen that asks for it gets a script manager (partial rendering off), so ScriptManager startup scripts are written.</summary>
+    ''' <summary>ASP.NET AJAX: the host page carries a script manager (partial rendering off), so ScriptManager startup scripts are written.</summary>
     Public Class AJAX
         Public Shared Function IsInstalled() As Boolean
             Return True
@@ -116,6 +116,7 @@ Namespace DotNetNuke.Framework
             MyBase.OnInit(e)
             Services.Installer.Installer.EnsureInstalled()
             jQuery.RequestRegistration() ' as DNN 6, every page carries jQuery
+            AJAX.RegisterScriptManager() ' last in the form, so controls added later keep their view state
             Dim ps = Entities.Portals.PortalController.GetCurrentPortalSettings()
             Dim pane As Control = FindControl("ContentPane")
             Dim user As UserInfo = UserController.GetCurrentUserInfo()

@@ -231,7 +231,7 @@ Namespace UI.Controls
         End Function
 
         Public Sub Reload()
-            Page.ClientScript.RegisterStartupScript(GetType(Page), "LoadVars" + ClientID, "LoadUploadVariables_" + ClientID + "();", True)
+            ScriptManager.RegisterStartupScript(Page, GetType(Page), "LoadVars" + ClientID, "LoadUploadVariables_" + ClientID + "();", True)
         End Sub
 
         Public Sub ClearUploadedFileName()
@@ -290,7 +290,7 @@ Namespace UI.Controls
                                                      "});" & _
                                                      "}; "
 
-                    Page.ClientScript.RegisterStartupScript(GetType(Page), "InitLoadVars" + ClientID, initUploadScript, True)
+                    ScriptManager.RegisterStartupScript(Page, GetType(Page), "InitLoadVars" + ClientID, initUploadScript, True)
 
                 End If
 
