@@ -21,8 +21,11 @@ var DS = window.DS || {};
     function fn(c) { return $.isFunction(c) ? c : (c ? new Function('$slideNumber', c) : $.noop); }
 
     function Slider(c, d) {
-        var me = this, it = d.introTextData || {}, sl = c.find('.DS-slide'), n = sl.length, p = sl.parent(),
-            nav = c.find('.DS-MainNavigator'), items = nav.find('.DS-navItem'), bar = c.find('.DS-progress'),
+        // A slide may show another slider module: its elements belong to that slider, not to this one.
+        function own(e) { return e.filter(function () { return !$(this).parentsUntil(c, '[id^="DreamSlider-"]').length; }); }
+        function my(s) { return own(c.find(s)); }
+        var me = this, it = d.introTextData || {}, sl = my('.DS-slide'), n = sl.length, p = sl.parent(),
+            nav = my('.DS-MainNavigator'), items = nav.find('.DS-navItem'), bar = my('.DS-progress'),
             cur = -1, busy = 0, pend = null, playing = 0, hover = 0, rounds = 0, timer, t0 = 0,
             W = +d.w || c.width(), H = +d.h || c.height(), T = +d.transitionTime || 0, I = +d.interval || 5000,
             IT = +it.transitionTime || 0, left = I, loop = +d.loop || 0, step = d.direction == 'backward' ? -1 : 1,
@@ -32,7 +35,7 @@ var DS = window.DS || {};
             m = m[1].length == 3 ? m[1].replace(/(.)/g, '$1$1') : m[1];
             m = 'rgba(' + parseInt(m.substr(0, 2), 16) + ',' + parseInt(m.substr(2, 2), 16) + ',' + parseInt(m.substr(4, 2), 16) + ',' + op + ')';
         }
-        sl.find('.DS-introtext').each(function () {
+        own(sl.find('.DS-introtext')).each(function () {
             var e = $(this);
             if (m) e.css('background-color', m);
             if (+it.w > 0) e.css('width', +it.w);
@@ -43,7 +46,7 @@ var DS = window.DS || {};
         p.css({ overflow: 'hidden', width: W, height: H });
         sl.css({ position: 'absolute', top: 0, left: 0, width: W, height: H, overflow: 'hidden' }).hide();
 
-        function intro(i) { return sl.eq(i).find('.DS-introtext').first(); }
+        function intro(i) { return own(sl.eq(i).find('.DS-introtext')).first(); }
         function rest(e) { var k = e.data('dsm'); if (k) e.stop(true).css({ opacity: 1, marginLeft: k[0], marginTop: k[1] }).show(); return k; }
         function off(e, out) {
             var k = e.data('dsm'), o = it.orientation || '', s = /right|bottom/.test(o) ? 1 : -1;
@@ -130,10 +133,10 @@ var DS = window.DS || {};
         });
         nav.find('.play').click(function (e) { e.preventDefault(); me.play(); });
         nav.find('.pause').click(function (e) { e.preventDefault(); me.pause(); });
-        c.find('.DS-prev').click(function (e) { e.preventDefault(); me.prev(); });
-        c.find('.DS-next').click(function (e) { e.preventDefault(); me.next(); });
+        my('.DS-prev').click(function (e) { e.preventDefault(); me.prev(); });
+        my('.DS-next').click(function (e) { e.preventDefault(); me.next(); });
         if (d.enableMainNavigator === false) nav.hide();
-        if (d.enableProgressBar === false) c.find('.DS-progressbar').hide();
+        if (d.enableProgressBar === false) my('.DS-progressbar').hide();
         if (d.autoPause) c.hover(function () { hover = 1; stop(); }, function () { hover = 0; run(); });
         if (d.mouseAutoScrollOnSlides) p.on('onwheel' in document ? 'wheel' : 'mousewheel DOMMouseScroll', function (e) {
             var o = e.originalEvent, v = o.deltaY || o.detail || -o.wheelDelta;
@@ -145,7 +148,7 @@ var DS = window.DS || {};
         playing = d.autoStart ? 1 : 0;
         btn();
         if (!n) return;
-        var pl = c.find('.DS-preloader').show();
+        var pl = my('.DS-preloader').show();
         setTimeout(function () {
             var a = Math.min(Math.max((+d.active || 1) - 1, 0), n - 1);
             pl.fadeOut(200);

@@ -4,7 +4,9 @@
   <tr><td>Slide</td><td><asp:CheckBox ID="chkEnabled" runat="server" Text="Enabled" />
     Language <asp:DropDownList ID="ddlLocale" runat="server"><asp:ListItem Value="all">All languages</asp:ListItem></asp:DropDownList>
     Order <asp:TextBox ID="txtSortOrder" runat="server" Columns="4" />
-    <asp:RegularExpressionValidator ID="valSortOrder" runat="server" ControlToValidate="txtSortOrder" ValidationExpression="^-?\d+$" ErrorMessage="Enter a whole number." Display="Dynamic" /></td></tr>
+    <asp:RegularExpressionValidator ID="valSortOrder" runat="server" ControlToValidate="txtSortOrder" ValidationExpression="^-?\d+$" ErrorMessage="Enter a whole number." Display="Dynamic" />
+    <asp:RequiredFieldValidator ID="valSortOrderRequired" runat="server" ControlToValidate="txtSortOrder" ErrorMessage="Enter the order." Display="Dynamic" />
+    <asp:RangeValidator ID="valSortOrderRange" runat="server" ControlToValidate="txtSortOrder" Type="Integer" MinimumValue="-2147483648" MaximumValue="2147483647" ErrorMessage="Enter a whole number from -2147483648 to 2147483647." Display="Dynamic" /></td></tr>
   <tr><td>Shows</td><td><asp:RadioButtonList ID="rblMode" runat="server" RepeatDirection="Horizontal" RepeatLayout="Flow">
     <asp:ListItem Value="0">Image</asp:ListItem><asp:ListItem Value="1">Modules</asp:ListItem><asp:ListItem Value="2">Media</asp:ListItem></asp:RadioButtonList></td></tr>
   <tr><td>Image</td><td><asp:TextBox ID="txtImagePath" runat="server" Columns="40" /> <asp:HyperLink ID="lnkImage" runat="server" Text="Pick" /> <asp:HyperLink ID="lnkCrop" runat="server" Text="Crop" />

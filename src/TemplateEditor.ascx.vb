@@ -88,19 +88,19 @@ Partial Class TemplateEditor
                 If propDoc.OuterXml.Contains("Properties") Then
                     Dim propDocRoot As XmlNode = propDoc.SelectSingleNode("Properties")
                     If propDocRoot.OuterXml.Contains("ReleaseDate") Then
-                        txtReleaseDate.Text = propDocRoot.SelectSingleNode("ReleaseDate").InnerText
+                        txtReleaseDate.Text = Server.HtmlDecode(propDocRoot.SelectSingleNode("ReleaseDate").InnerText)
                     End If
                     If propDocRoot.OuterXml.Contains("Description") Then
-                        txtDescription.Text = propDocRoot.SelectSingleNode("Description").InnerText
+                        txtDescription.Text = Server.HtmlDecode(propDocRoot.SelectSingleNode("Description").InnerText)
                     End If
                     If propDocRoot.OuterXml.Contains("Author") Then
-                        txtAuthor.Text = propDocRoot.SelectSingleNode("Author").InnerText
+                        txtAuthor.Text = Server.HtmlDecode(propDocRoot.SelectSingleNode("Author").InnerText)
                     End If
                     If propDocRoot.OuterXml.Contains("Category") Then
-                        txtCategory.Text = propDocRoot.SelectSingleNode("Category").InnerText
+                        txtCategory.Text = Server.HtmlDecode(propDocRoot.SelectSingleNode("Category").InnerText)
                     End If
                     If propDocRoot.OuterXml.Contains("Email") Then
-                        txtEmail.Text = propDocRoot.SelectSingleNode("Email").InnerText
+                        txtEmail.Text = Server.HtmlDecode(propDocRoot.SelectSingleNode("Email").InnerText)
                     End If
                     If propDocRoot.OuterXml.Contains("Screenshot") Then
                         If File.Exists(Server.MapPath(GetTemplateVirtualPath(TemplateName) & "/" & propDocRoot.SelectSingleNode("Screenshot").InnerText)) Then
@@ -600,7 +600,7 @@ Partial Class TemplateEditor
                 strCurrentState = "image"
             End If
             Dim imgFileName As Image = TryCast(e.Item.FindControl("imgFileName"), Image)
-            If (Not (imgFileName) Is Nothing) Then
+            If (Not (imgFileName) Is Nothing) AndAlso strExtension <> "" Then
                 imgFileName.ImageUrl = Me.GetResPath("extension/" & strExtension.Remove(0, 1) + ".png")
             End If
             Dim lblFileName As Label = TryCast(e.Item.FindControl("lblFileName"), Label)

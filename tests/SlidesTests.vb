@@ -59,9 +59,11 @@ Public Class SlidesTests
     End Sub
 
     <Fact>
-    Public Sub NonNumericSortOrderIsRefused()
-        Dim page As String = Save(New Site("admin"), Panel & "EditContent", New Dictionary(Of String, String) From {{"txtTitle", "X"}, {"txtSortOrder", "abc"}})
-        Assert.Contains("value=""abc""", page)
+    Public Sub OrderThatIsNoWholeNumberIsRefusedWithAMessage()
+        For Each entry As String() In {({"abc", "Enter a whole number."}), ({"", "Enter the order."}), ({"99999999999", "Enter a whole number from"})}
+            Dim page As String = Save(New Site("admin"), Panel & "EditContent", New Dictionary(Of String, String) From {{"txtTitle", "X"}, {"txtSortOrder", entry(0)}})
+            Assert.Matches("<span id=""[^""]*valSortOrder\w*""(?![^>]*display:none)[^>]*>" & Regex.Escape(entry(1)), page)
+        Next
         Assert.Empty(c.ListSlides(1, "", 0, 10, False, True))
     End Sub
 

@@ -149,6 +149,24 @@ Public Class TemplatesTests
     End Sub
 
     <Fact>
+    Public Sub EditorShowsPropertiesAsTypedAndAnUnchangedSaveStoresTheSame()
+        PostBack(Act(S.Get(List), T, "btnEdit"), "cmdUpdate", "txtAuthor", "O'Neil & Co")
+        Dim props As String = Path.Combine(Root, T, "Properties.xml"), stored As String = File.ReadAllText(props)
+        Dim page As String = Act(S.Get(List), T, "btnEdit")
+        Assert.Equal("O'Neil & Co", Site.Attr(Regex.Match(page, "<input[^>]*txtAuthor[^>]*>").Value, "value"))
+        PostBack(page, "cmdUpdate")
+        Assert.Equal(stored, File.ReadAllText(props))
+    End Sub
+
+    <Fact>
+    Public Sub EditorListsAFileWithoutExtensionAmongTheOthers()
+        File.WriteAllText(Path.Combine(Root, T, "notes"), "n")
+        Dim page As String = Act(S.Get(List), T, "btnEdit")
+        Row(page, "lblFileName", "notes")
+        Row(page, "lblFileName", "style.css")
+    End Sub
+
+    <Fact>
     Public Sub FileManagerUploadsUnzipsRenamesCopiesPastesDeletesAndDownloads()
         Dim d As String = Path.Combine(Root, T)
         Dim page As String = Click(Act(S.Get(List), T, "btnEdit"), "cmdUploadFile", "pack.zip", Zip("extra.css"))

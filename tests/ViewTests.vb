@@ -71,7 +71,7 @@ Public Class ViewTests
         Dim links = Regex.Matches(s.Get("Default.aspx?tabid=2"), "href=""([^""]*Style\.ashx[^""]*)""").Cast(Of Match).Select(Function(x) WebUtility.HtmlDecode(x.Groups(1).Value)).ToList()
         Assert.Equal(2, links.Count)
         Dim css As String = s.Get(links(1))
-        Assert.Contains(".DS-Borna{position:relative;width:calc(640px + 200px);height:308px;border:1px solid #CCCCCC", css)
+        Assert.Contains("#DreamSlider-3{position:relative;width:calc(640px + 200px);height:308px;border:1px solid #CCCCCC", css)
         Assert.Equal(css, File.ReadAllText(cache))
         Assert.Contains(".tip-3{", s.Get(links(0)))
         Assert.Equal(css, File.ReadAllText(cache))
@@ -108,16 +108,52 @@ Public Class ViewTests
     End Sub
 
     <Fact>
+    Public Sub EachModulesStylesheetScopesItsRulesToItsOwnContainer()
+        Save(1, "Template", "Simple") : Add("A", 1)
+        Save(M) : Add("B")
+        Dim s As New Site(), seen As New List(Of String)
+        For Each tab As String In {"1", "2"}
+            For Each link As Match In Regex.Matches(s.Get("Default.aspx?tabid=" & tab), "href=""([^""]*(?:ModuleID=|DreamSlider/)(\d+)[^""]*)""")
+                Dim css As String = s.Get(WebUtility.HtmlDecode(link.Groups(1).Value))
+                Dim selectors = Regex.Matches(Regex.Replace(css, "\{[^}]*\}", ","), "[^,\s][^,]*").Cast(Of Match)
+                Assert.All(selectors, Sub(x) Assert.StartsWith("#DreamSlider-" & link.Groups(2).Value, x.Value))
+                seen.Add(link.Groups(2).Value)
+            Next
+        Next
+        Assert.Contains("1", seen) : Assert.Contains("3", seen)
+    End Sub
+
+    ''' <summary>The page's DOM after chromium ran its scripts for 1.8 s of virtual time.</summary>
+    Private Shared Function Dom(ByVal url As String) As String
+        Dim profile As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Dim p As Process = Process.Start(New ProcessStartInfo("/usr/bin/chromium", "--headless --no-sandbox --disable-gpu --disable-background-networking --no-first-run --user-data-dir=" & profile &
+            " --virtual-time-budget=1800 --dump-dom " & Site.BaseUrl & url) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        p.StandardError.ReadToEndAsync()
+        Dim text As String = p.StandardOutput.ReadToEnd()
+        p.WaitForExit()
+        Directory.Delete(profile, True)
+        Return text
+    End Function
+
+    ''' <summary>Titles of the active slides, in page order.</summary>
+    Private Shared Function Active(ByVal dom As String) As String
+        Return String.Join(",", Regex.Matches(dom, "(?s)class=""DS-slide[^""]*DS-active""[^>]*>.*?<h3>(\w+)</h3>").Cast(Of Match).Select(Function(x) x.Groups(1).Value))
+    End Function
+
+    <Fact>
     Public Sub SliderMovesToTheNextSlideInChromium()
         Save(M, "Interval", "1000")
         Add("A", sortOrder:=1) : Add("B", sortOrder:=2) : Add("C", sortOrder:=3)
-        Dim profile As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Dim p As Process = Process.Start(New ProcessStartInfo("/usr/bin/chromium", "--headless --no-sandbox --disable-gpu --disable-background-networking --no-first-run --user-data-dir=" & profile &
-            " --virtual-time-budget=1800 --dump-dom " & Site.BaseUrl & "Default.aspx?tabid=2") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        p.StandardError.ReadToEndAsync()
-        Dim dom As String = p.StandardOutput.ReadToEnd()
-        p.WaitForExit()
-        Directory.Delete(profile, True)
-        Assert.Equal("B", Regex.Match(dom, "(?s)class=""DS-slide[^""]*DS-active""[^>]*>.*?<h3>(\w+)</h3>").Groups(1).Value)
+        Assert.Equal("B", Active(Dom("Default.aspx?tabid=2")))
+    End Sub
+
+    <Fact>
+    Public Sub SliderInsideASlideAndTheSliderAroundItEachStepThroughTheirOwnSlides()
+        Save(M, "Interval", "1000")
+        Add("InnerA", sortOrder:=1) : Add("InnerB", sortOrder:=2)
+        Save(1, "Interval", "1000")
+        Add("Outer", 1, sortOrder:=1, mode:=1, modules:="<iModules><iModule><ModuleId>3</ModuleId><TabId>2</TabId></iModule></iModules>")
+        Add("A", 1, sortOrder:=2)
+        Assert.Equal("InnerB,A", Active(Dom("Default.aspx?tabid=1")))
     End Sub
 End Class
