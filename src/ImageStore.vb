@@ -1,23 +1,35 @@
 Imports System.IO
 
-''' <summary>The image handler's server cache: one file per id in a folder.</summary>
+''' <summary>
+''' The image handler's server cache. Each image is kept as one file, named by its ID, in a
+''' folder.
+''' </summary>
 Class ImageStore
     Implements IImageStore
+
     Private ReadOnly Folder As String
 
-    Public Sub New(ByVal folder As String)
-        Me.Folder = folder
+    Public Sub New(ByVal strFolder As String)
+        Folder = strFolder
     End Sub
 
-    Public Sub Add(ByVal id As String, ByVal data As Byte()) Implements IImageStore.Add
+    ''' <summary>
+    ''' Writes the data under the ID, creating the folder first when it does not exist yet.
+    ''' </summary>
+    Public Sub Add(ByVal strId As String, ByVal arrData As Byte()) Implements IImageStore.Add
         Directory.CreateDirectory(Folder)
-        File.WriteAllBytes(Path.Combine(Folder, id), data)
+        File.WriteAllBytes(Path.Combine(Folder, strId), arrData)
     End Sub
 
-    Public Function TryTransmitIfContains(ByVal id As String, ByVal response As HttpResponseBase, ByVal TheCachePath As String) As Boolean Implements IImageStore.TryTransmitIfContains
-        Dim f As String = Path.Combine(TheCachePath, id)
-        If Not File.Exists(f) Then Return False
-        response.BinaryWrite(File.ReadAllBytes(f))
+    ''' <summary>
+    ''' Writes the stored copy to the response when the cache folder holds one, and returns
+    ''' whether it did.
+    ''' </summary>
+    Public Function TryTransmitIfContains(ByVal strId As String, ByVal objResponse As HttpResponseBase, ByVal TheCachePath As String) As Boolean Implements IImageStore.TryTransmitIfContains
+        Dim strFileName As String = Path.Combine(TheCachePath, strId)
+        If Not File.Exists(strFileName) Then Return False
+        objResponse.BinaryWrite(File.ReadAllBytes(strFileName))
         Return True
     End Function
+
 End Class

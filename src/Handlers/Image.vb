@@ -3,9 +3,19 @@ Imports System.Drawing.Imaging
 Imports System.IO
 Imports DotNetNuke.Entities.Portals
 
-''' <summary>Handlers/Image.ashx: the image at Path resized to Width x Height by ResizeMode, kept in the server cache.</summary>
+''' <summary>
+''' Handlers/Image.ashx: serves the image at Path resized to Width by Height by ResizeMode, and
+''' keeps the result in the server cache.
+''' </summary>
 Public Class ImageHandler
     Implements IHttpHandler
+
+    ''' <summary>
+    ''' Returns True for "true" or "enable" in any letter case.
+    ''' </summary>
+    Private Shared Function IsOn(ByVal strValue As String) As Boolean
+        Return Not strValue Is Nothing AndAlso (strValue.ToLower = "true" OrElse strValue.ToLower = "enable")
+    End Function
 
     Public ReadOnly Property IsReusable As Boolean Implements IHttpHandler.IsReusable
         Get
@@ -13,56 +23,124 @@ Public Class ImageHandler
         End Get
     End Property
 
-    Private Shared Function IsOn(ByVal v As String) As Boolean
-        Return v IsNot Nothing AndAlso (v.ToLower = "true" OrElse v.ToLower = "enable")
-    End Function
-
+    ''' <summary>
+    ''' Writes the resized image: a JPEG for .jpg and .jpeg sources, a PNG for any other. A
+    ''' width or height of 0 follows the image's proportions; with both 0 the size is kept.
+    ''' </summary>
     Public Sub ProcessRequest(ByVal context As HttpContext) Implements IHttpHandler.ProcessRequest
-        Dim q As NameValueCollection = context.Request.QueryString, r As HttpResponse = context.Response
-        Dim src As String = q("Path"), w As Integer = CInt(Val(q("Width"))), h As Integer = CInt(Val(q("Height")))
-        Dim crop As Boolean = String.Equals(q("ResizeMode"), ImageResizeMode.Crop.ToString, StringComparison.OrdinalIgnoreCase)
-        Dim qs As String = If(q("ImageQuality"), "").ToLower
-        Dim quality As Long = If(IsNumeric(qs), CLng(qs), If(qs = "high", 100, If(qs = "low", 50, 85)))
-        Dim jpeg As Boolean = Regex.IsMatch(src, "\.jpe?g$", RegexOptions.IgnoreCase)
-        Dim home As String = PortalController.GetCurrentPortalSettings().HomeDirectoryMapPath
-        Dim file As String = Nothing, stamp As String = ""
-        If Utils.IsLocalImage(src) Then
-            file = If(src.StartsWith("/") OrElse src.StartsWith("~"), context.Server.MapPath(src), Path.Combine(home, src))
-            stamp = IO.File.GetLastWriteTimeUtc(file).Ticks.ToString
+        Dim objQueryString As NameValueCollection = context.Request.QueryString
+        Dim objResponse As HttpResponse = context.Response
+        Dim strImagePath As String = objQueryString("Path")
+        Dim intWidth As Integer = CInt(Val(objQueryString("Width")))
+        Dim intHeight As Integer = CInt(Val(objQueryString("Height")))
+        Dim blnCrop As Boolean = String.Equals(objQueryString("ResizeMode"), ImageResizeMode.Crop.ToString, StringComparison.OrdinalIgnoreCase)
+
+        ' ImageQuality is a number, or "high" (100), "low" (50) or anything else (85).
+        Dim strQuality As String = objQueryString("ImageQuality")
+        If strQuality Is Nothing Then strQuality = ""
+        strQuality = strQuality.ToLower
+        Dim lngQuality As Long
+        If IsNumeric(strQuality) Then
+            lngQuality = CLng(strQuality)
+        Else
+            Select Case strQuality
+                Case "high"
+                    lngQuality = 100
+                Case "low"
+                    lngQuality = 50
+                Case Else
+                    lngQuality = 85
+            End Select
         End If
-        r.ContentType = If(jpeg, "image/jpeg", "image/png")
-        If IsOn(q("ClientCache")) Then
-            r.Cache.SetCacheability(HttpCacheability.Public)
-            r.Cache.SetExpires(Date.Now.AddHours(Val(q("ClientCacheExpiration"))))
+
+        Dim blnJpeg As Boolean = Regex.IsMatch(strImagePath, "\.jpe?g$", RegexOptions.IgnoreCase)
+        Dim strHomePath As String = PortalController.GetCurrentPortalSettings().HomeDirectoryMapPath
+
+        ' A local image is read from disk, and its write time joins the cache ID so an edited
+        ' file is resized again. Any other image is downloaded.
+        Dim strFileName As String = Nothing
+        Dim strStamp As String = ""
+        If Utils.IsLocalImage(strImagePath) Then
+            If strImagePath.StartsWith("/") OrElse strImagePath.StartsWith("~") Then
+                strFileName = context.Server.MapPath(strImagePath)
+            Else
+                strFileName = Path.Combine(strHomePath, strImagePath)
+            End If
+            strStamp = File.GetLastWriteTimeUtc(strFileName).Ticks.ToString
         End If
-        Dim folder As String = Path.Combine(home, "DreamSlider", "Cache")
-        Dim store As IImageStore = New ImageStore(folder)
-        Dim id As String = Utils.MD5CalcString(String.Join("|", src, stamp, w, h, crop, quality)) & If(jpeg, ".jpg", ".png")
-        Dim cache As Boolean = IsOn(If(q("ServerCache"), "true"))
-        If cache AndAlso store.TryTransmitIfContains(id, New HttpResponseWrapper(r), folder) Then Return
-        Dim data As Byte()
-        Using img As Drawing.Image = If(file Is Nothing, Drawing.Image.FromStream(New MemoryStream(New Net.WebClient().DownloadData(src))), Drawing.Image.FromFile(file))
-            If w <= 0 AndAlso h <= 0 Then w = img.Width : h = img.Height
-            If w <= 0 Then w = img.Width * h \ img.Height
-            If h <= 0 Then h = img.Height * w \ img.Width
-            ' Fit scales the whole image into the area, Crop fills the area and cuts what overflows; both centre it.
-            Dim s As Double = If(crop, Math.Max(w / img.Width, h / img.Height), Math.Min(w / img.Width, h / img.Height))
-            Dim dw As Integer = CInt(img.Width * s), dh As Integer = CInt(img.Height * s)
-            Using bmp As New Bitmap(w, h), g As Graphics = Graphics.FromImage(bmp), ms As New MemoryStream
-                g.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                If jpeg Then g.Clear(Color.White)
-                g.DrawImage(img, (w - dw) \ 2, (h - dh) \ 2, dw, dh)
-                If jpeg Then
-                    Dim ep As New EncoderParameters(1)
-                    ep.Param(0) = New EncoderParameter(Imaging.Encoder.Quality, quality)
-                    bmp.Save(ms, ImageCodecInfo.GetImageEncoders().First(Function(c) c.MimeType = "image/jpeg"), ep)
+
+        Dim strExtension As String
+        If blnJpeg Then
+            objResponse.ContentType = "image/jpeg"
+            strExtension = ".jpg"
+        Else
+            objResponse.ContentType = "image/png"
+            strExtension = ".png"
+        End If
+        If IsOn(objQueryString("ClientCache")) Then
+            objResponse.Cache.SetCacheability(HttpCacheability.Public)
+            objResponse.Cache.SetExpires(Date.Now.AddHours(Val(objQueryString("ClientCacheExpiration"))))
+        End If
+
+        ' The server cache is on unless ServerCache says otherwise.
+        Dim strCacheFolder As String = Path.Combine(strHomePath, "DreamSlider", "Cache")
+        Dim objImageStore As IImageStore = New ImageStore(strCacheFolder)
+        Dim strCacheId As String = Utils.MD5CalcString(String.Join("|", strImagePath, strStamp, intWidth, intHeight, blnCrop, lngQuality)) & strExtension
+        Dim strServerCache As String = objQueryString("ServerCache")
+        If strServerCache Is Nothing Then strServerCache = "true"
+        Dim blnServerCache As Boolean = IsOn(strServerCache)
+        If blnServerCache AndAlso objImageStore.TryTransmitIfContains(strCacheId, New HttpResponseWrapper(objResponse), strCacheFolder) Then Exit Sub
+
+        Dim arrData As Byte()
+        Dim objImage As Drawing.Image
+        If strFileName Is Nothing Then
+            Dim objWebClient As New Net.WebClient
+            objImage = Drawing.Image.FromStream(New MemoryStream(objWebClient.DownloadData(strImagePath)))
+        Else
+            objImage = Drawing.Image.FromFile(strFileName)
+        End If
+        Using objImage
+            If intWidth <= 0 AndAlso intHeight <= 0 Then
+                intWidth = objImage.Width
+                intHeight = objImage.Height
+            End If
+            If intWidth <= 0 Then intWidth = objImage.Width * intHeight \ objImage.Height
+            If intHeight <= 0 Then intHeight = objImage.Height * intWidth \ objImage.Width
+            ' Fit scales the whole image into the area, Crop fills the area and cuts what
+            ' overflows; both centre it.
+            Dim dblScale As Double
+            If blnCrop Then
+                dblScale = Math.Max(intWidth / objImage.Width, intHeight / objImage.Height)
+            Else
+                dblScale = Math.Min(intWidth / objImage.Width, intHeight / objImage.Height)
+            End If
+            Dim intDrawWidth As Integer = CInt(objImage.Width * dblScale)
+            Dim intDrawHeight As Integer = CInt(objImage.Height * dblScale)
+            Using objBitmap As New Bitmap(intWidth, intHeight), objGraphics As Graphics = Graphics.FromImage(objBitmap), objStream As New MemoryStream
+                objGraphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
+                ' A JPEG has no transparency, so the margins of a fitted image are white.
+                If blnJpeg Then objGraphics.Clear(Color.White)
+                objGraphics.DrawImage(objImage, (intWidth - intDrawWidth) \ 2, (intHeight - intDrawHeight) \ 2, intDrawWidth, intDrawHeight)
+                If blnJpeg Then
+                    Dim objEncoderParameters As New EncoderParameters(1)
+                    objEncoderParameters.Param(0) = New EncoderParameter(Imaging.Encoder.Quality, lngQuality)
+                    Dim objJpegCodec As ImageCodecInfo = Nothing
+                    For Each objCodec As ImageCodecInfo In ImageCodecInfo.GetImageEncoders()
+                        If objCodec.MimeType = "image/jpeg" Then
+                            objJpegCodec = objCodec
+                            Exit For
+                        End If
+                    Next
+                    objBitmap.Save(objStream, objJpegCodec, objEncoderParameters)
                 Else
-                    bmp.Save(ms, ImageFormat.Png)
+                    objBitmap.Save(objStream, ImageFormat.Png)
                 End If
-                data = ms.ToArray()
+                arrData = objStream.ToArray()
             End Using
         End Using
-        If cache Then store.Add(id, data)
-        r.BinaryWrite(data)
+
+        If blnServerCache Then objImageStore.Add(strCacheId, arrData)
+        objResponse.BinaryWrite(arrData)
     End Sub
+
 End Class
