@@ -32,12 +32,11 @@ Partial Public Class Configuration
             ' load together. The check has to come before Items.Add, which throws on a duplicate
             ' key.
             If HttpContext.Current.Items("DotNetNuke-JQuery") Is Nothing Then
-                ' The version string loses its dots and only the first two digits are compared.
-                ' For example, "1.6.2" becomes "162", then "16", so the framework registration is
-                ' used. "1.4.4" gives "14" and falls back to the jQuery.js embedded in this
-                ' assembly. A version with fewer than two digits makes Substring throw, which the
-                ' Catch below reports.
-                If Integer.Parse(jQuery.Version.Replace(".", "").Substring(0, 2)) >= 16 Then
+                ' The version is compared part by part. For example, "1.6.2" and "1.10.2" use the
+                ' framework registration, while "1.4.4" falls back to the jQuery.js embedded in
+                ' this assembly. A version with fewer than two parts makes Version throw, which
+                ' the Catch below reports.
+                If New Version(jQuery.Version) >= New Version(1, 6) Then
                     jQuery.RequestRegistration()
                 Else
                     Page.ClientScript.RegisterClientScriptInclude("DotNetNuke-JQuery", Page.ClientScript.GetWebResourceUrl(GetType(Configuration), "jQuery.js"))
@@ -175,14 +174,15 @@ Partial Public Class Configuration
                             ' Categories are listed in the order they are first met while walking
                             ' the folders. A name is added only once, even when many templates
                             ' share it.
-                            Dim CurrentCategory As String = CurrentNode.SelectSingleNode("Category").InnerText
+                            Dim CurrentCategory As String = String.Empty
+                            If Not CurrentNode.SelectSingleNode("Category") Is Nothing Then CurrentCategory = CurrentNode.SelectSingleNode("Category").InnerText
                             If CurrentCategory.Length > 0 AndAlso Not Categories.Contains(CurrentCategory) Then
                                 Categories.Add(CurrentCategory)
                             End If
-                            If CurrentNode.OuterXml.Contains("Category") Then
+                            If Not CurrentNode.SelectSingleNode("Category") Is Nothing Then
                                 template.Category = CurrentNode.SelectSingleNode("Category").InnerText
                             End If
-                            If CurrentNode.OuterXml.Contains("Screenshot") Then
+                            If Not CurrentNode.SelectSingleNode("Screenshot") Is Nothing Then
                                 ' The Screenshot element is a path relative to the template
                                 ' folder. It is used only if that file exists; otherwise the
                                 ' placeholder set above stays.
@@ -636,128 +636,128 @@ Partial Public Class Configuration
                     ' here. Empty elements are skipped, so a template can leave a field at its
                     ' current value. Only the fields listed below come from the template; the rest
                     ' keep whatever the form already holds, for example when switching templates.
-                    If CurrentNode.OuterXml.Contains("width") Then
+                    If Not CurrentNode.SelectSingleNode("width") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("width").InnerText) Then
                             txtWidth.Text = CurrentNode.SelectSingleNode("width").InnerText
                         End If
                     End If
 
-                    If CurrentNode.OuterXml.Contains("height") Then
+                    If Not CurrentNode.SelectSingleNode("height") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("height").InnerText) Then
                             txtHeight.Text = CurrentNode.SelectSingleNode("height").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("SidebarWidth") Then
+                    If Not CurrentNode.SelectSingleNode("SidebarWidth") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("SidebarWidth").InnerText) Then
                             txtSidebarWidth.Text = CurrentNode.SelectSingleNode("SidebarWidth").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("BorderWidth") Then
+                    If Not CurrentNode.SelectSingleNode("BorderWidth") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("BorderWidth").InnerText) Then
                             txtBorderWidth.Text = CurrentNode.SelectSingleNode("BorderWidth").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("BorderColor") Then
+                    If Not CurrentNode.SelectSingleNode("BorderColor") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("BorderColor").InnerText) Then
                             txtBorderColor.Text = CurrentNode.SelectSingleNode("BorderColor").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("BackgroundColor") Then
+                    If Not CurrentNode.SelectSingleNode("BackgroundColor") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("BackgroundColor").InnerText) Then
                             txtBackgroundColor.Text = CurrentNode.SelectSingleNode("BackgroundColor").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("PreloadColor") Then
+                    If Not CurrentNode.SelectSingleNode("PreloadColor") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("PreloadColor").InnerText) Then
                             txtPreloadColor.Text = CurrentNode.SelectSingleNode("PreloadColor").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("Effect") Then
+                    If Not CurrentNode.SelectSingleNode("Effect") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("Effect").InnerText) Then
                             ddlEffect.SelectedValue = CurrentNode.SelectSingleNode("Effect").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("TransitionEffect") Then
+                    If Not CurrentNode.SelectSingleNode("TransitionEffect") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("TransitionEffect").InnerText) Then
                             ddlTransitionEffect.SelectedValue = CurrentNode.SelectSingleNode("TransitionEffect").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("Orientation") Then
+                    If Not CurrentNode.SelectSingleNode("Orientation") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("Orientation").InnerText) Then
                             ddlOrientation.SelectedValue = CurrentNode.SelectSingleNode("Orientation").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("SlideLayout") Then
+                    If Not CurrentNode.SelectSingleNode("SlideLayout") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("SlideLayout").InnerText) Then
                             ddlSlideLayout.SelectedValue = CurrentNode.SelectSingleNode("SlideLayout").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("ShowController") Then
+                    If Not CurrentNode.SelectSingleNode("ShowController") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("ShowController").InnerText) Then
                             ddlShowController.SelectedValue = CurrentNode.SelectSingleNode("ShowController").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("ShowMainNavigator") Then
+                    If Not CurrentNode.SelectSingleNode("ShowMainNavigator") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("ShowMainNavigator").InnerText) Then
                             ddlShowMainNavigator.SelectedValue = CurrentNode.SelectSingleNode("ShowMainNavigator").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("ShowIntrotext") Then
+                    If Not CurrentNode.SelectSingleNode("ShowIntrotext") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("ShowIntrotext").InnerText) Then
                             ddlIntrotext.SelectedValue = CurrentNode.SelectSingleNode("ShowIntrotext").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("IntroEffect") Then
+                    If Not CurrentNode.SelectSingleNode("IntroEffect") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("IntroEffect").InnerText) Then
                             ddlIntroEffect.SelectedValue = CurrentNode.SelectSingleNode("IntroEffect").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("IntroOrientation") Then
+                    If Not CurrentNode.SelectSingleNode("IntroOrientation") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("IntroOrientation").InnerText) Then
                             ddlIntroOrientation.SelectedValue = CurrentNode.SelectSingleNode("IntroOrientation").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("ExitBehavior") Then
+                    If Not CurrentNode.SelectSingleNode("ExitBehavior") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("ExitBehavior").InnerText) Then
                             ddlExitBehavior.SelectedValue = CurrentNode.SelectSingleNode("ExitBehavior").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("IntroBorderWidth") Then
+                    If Not CurrentNode.SelectSingleNode("IntroBorderWidth") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("IntroBorderWidth").InnerText) Then
                             txtIntroBorderWidth.Text = CurrentNode.SelectSingleNode("IntroBorderWidth").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("IntroBorderColor") Then
+                    If Not CurrentNode.SelectSingleNode("IntroBorderColor") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("IntroBorderColor").InnerText) Then
                             txtIntroBorderColor.Text = CurrentNode.SelectSingleNode("IntroBorderColor").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("IntroBackgroundOpacity") Then
+                    If Not CurrentNode.SelectSingleNode("IntroBackgroundOpacity") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("IntroBackgroundOpacity").InnerText) Then
                             ddlIntroBackgroundOpacity.SelectedValue = CurrentNode.SelectSingleNode("IntroBackgroundOpacity").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("IntroBackgroundColor") Then
+                    If Not CurrentNode.SelectSingleNode("IntroBackgroundColor") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("IntroBackgroundColor").InnerText) Then
                             txtIntroBackgroundColor.Text = CurrentNode.SelectSingleNode("IntroBackgroundColor").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("IntroWidth") Then
+                    If Not CurrentNode.SelectSingleNode("IntroWidth") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("IntroWidth").InnerText) Then
                             txtIntroWidth.Text = CurrentNode.SelectSingleNode("IntroWidth").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("IntroHeight") Then
+                    If Not CurrentNode.SelectSingleNode("IntroHeight") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("IntroHeight").InnerText) Then
                             txtIntroHeight.Text = CurrentNode.SelectSingleNode("IntroHeight").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("ShowProgressBar") Then
+                    If Not CurrentNode.SelectSingleNode("ShowProgressBar") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("ShowProgressBar").InnerText) Then
                             ddlShowProgressBar.SelectedValue = CurrentNode.SelectSingleNode("ShowProgressBar").InnerText
                         End If
                     End If
-                    If CurrentNode.OuterXml.Contains("ProgressBarColor") Then
+                    If Not CurrentNode.SelectSingleNode("ProgressBarColor") Is Nothing Then
                         If Not String.IsNullOrEmpty(CurrentNode.SelectSingleNode("ProgressBarColor").InnerText) Then
                             txtProgressBarColor.Text = CurrentNode.SelectSingleNode("ProgressBarColor").InnerText
                         End If

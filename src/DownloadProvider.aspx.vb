@@ -18,6 +18,13 @@ Public Class DownloadProvider
 
             Filename = Path.GetFileName(strFile)
 
+            ' Only files inside the module's Templates folder are sent.
+            Dim strTemplatesPath As String = Path.GetFullPath(Server.MapPath("Templates")).TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
+            If Not Path.GetFullPath(Server.MapPath(strFile)).StartsWith(strTemplatesPath, StringComparison.OrdinalIgnoreCase) Then
+                Response.StatusCode = 404
+                Response.End()
+            End If
+
             Response.ContentType = "application/octet-stream"
             Response.AddHeader("Content-Disposition", "attachment; filename=" & Filename)
             Response.WriteFile(Server.MapPath(strFile))

@@ -21,7 +21,7 @@ Partial Class TemplateEditor
     Private Sub RegisterJavaScript()
         Try
             If HttpContext.Current.Items("DotNetNuke-JQuery") Is Nothing Then
-                If Integer.Parse(jQuery.Version.Replace(".", "").Substring(0, 2)) >= 16 Then
+                If New Version(jQuery.Version) >= New Version(1, 6) Then
                     jQuery.RequestRegistration()
                 Else
                     Page.ClientScript.RegisterClientScriptInclude("DotNetNuke-JQuery", Page.ClientScript.GetWebResourceUrl(GetType(TemplateEditor), "jQuery.js"))
@@ -87,22 +87,22 @@ Partial Class TemplateEditor
                 propDoc.Load(propertiesPath)
                 If propDoc.OuterXml.Contains("Properties") Then
                     Dim propDocRoot As XmlNode = propDoc.SelectSingleNode("Properties")
-                    If propDocRoot.OuterXml.Contains("ReleaseDate") Then
+                    If Not propDocRoot.SelectSingleNode("ReleaseDate") Is Nothing Then
                         txtReleaseDate.Text = Server.HtmlDecode(propDocRoot.SelectSingleNode("ReleaseDate").InnerText)
                     End If
-                    If propDocRoot.OuterXml.Contains("Description") Then
+                    If Not propDocRoot.SelectSingleNode("Description") Is Nothing Then
                         txtDescription.Text = Server.HtmlDecode(propDocRoot.SelectSingleNode("Description").InnerText)
                     End If
-                    If propDocRoot.OuterXml.Contains("Author") Then
+                    If Not propDocRoot.SelectSingleNode("Author") Is Nothing Then
                         txtAuthor.Text = Server.HtmlDecode(propDocRoot.SelectSingleNode("Author").InnerText)
                     End If
-                    If propDocRoot.OuterXml.Contains("Category") Then
+                    If Not propDocRoot.SelectSingleNode("Category") Is Nothing Then
                         txtCategory.Text = Server.HtmlDecode(propDocRoot.SelectSingleNode("Category").InnerText)
                     End If
-                    If propDocRoot.OuterXml.Contains("Email") Then
+                    If Not propDocRoot.SelectSingleNode("Email") Is Nothing Then
                         txtEmail.Text = Server.HtmlDecode(propDocRoot.SelectSingleNode("Email").InnerText)
                     End If
-                    If propDocRoot.OuterXml.Contains("Screenshot") Then
+                    If Not propDocRoot.SelectSingleNode("Screenshot") Is Nothing Then
                         If File.Exists(Server.MapPath(GetTemplateVirtualPath(TemplateName) & "/" & propDocRoot.SelectSingleNode("Screenshot").InnerText)) Then
                             Me.imgTemplate.ImageUrl = ResolveUrl("Handlers/Image.ashx?Path=" & Server.UrlEncode(GetTemplateVirtualPath(TemplateName) & "/" & propDocRoot.SelectSingleNode("Screenshot").InnerText) & "&PortalId=" & PortalId.ToString & "&ModuleId=" & ModuleId.ToString & "&Width=250&Height=250")
                         End If
@@ -138,11 +138,11 @@ Partial Class TemplateEditor
 
             Dim docRoot As XmlNode = propDoc.SelectSingleNode("Properties")
 
-            docRoot.SelectSingleNode("ReleaseDate").InnerText = Server.HtmlEncode(txtReleaseDate.Text.Trim)
-            docRoot.SelectSingleNode("Author").InnerText = Server.HtmlEncode(txtAuthor.Text.Trim)
-            docRoot.SelectSingleNode("Category").InnerText = Server.HtmlEncode(txtCategory.Text.Trim)
-            docRoot.SelectSingleNode("Description").InnerText = Server.HtmlEncode(txtDescription.Text.Trim)
-            docRoot.SelectSingleNode("Email").InnerText = Server.HtmlEncode(txtEmail.Text.Trim)
+            If Not docRoot.SelectSingleNode("ReleaseDate") Is Nothing Then docRoot.SelectSingleNode("ReleaseDate").InnerText = Server.HtmlEncode(txtReleaseDate.Text.Trim)
+            If Not docRoot.SelectSingleNode("Author") Is Nothing Then docRoot.SelectSingleNode("Author").InnerText = Server.HtmlEncode(txtAuthor.Text.Trim)
+            If Not docRoot.SelectSingleNode("Category") Is Nothing Then docRoot.SelectSingleNode("Category").InnerText = Server.HtmlEncode(txtCategory.Text.Trim)
+            If Not docRoot.SelectSingleNode("Description") Is Nothing Then docRoot.SelectSingleNode("Description").InnerText = Server.HtmlEncode(txtDescription.Text.Trim)
+            If Not docRoot.SelectSingleNode("Email") Is Nothing Then docRoot.SelectSingleNode("Email").InnerText = Server.HtmlEncode(txtEmail.Text.Trim)
 
             propDoc.Save(propertiesPath)
         End If
@@ -432,7 +432,7 @@ Partial Class TemplateEditor
         objDirInfo = New DirectoryInfo(Path)
         objFiles2 = objDirInfo.GetFiles()
         objSubs = Directory.GetDirectories(Path)
-        If objFiles2.Length <> 0 Then
+        If objFiles2.Length <> 0 OrElse objSubs.Length <> 0 Then
             For Each objFile In objFiles2
                 objRow = table.NewRow
                 FileName = objFile.FullName.Replace(IO.Path.GetFullPath(GetTemplatePhysicalPath(TemplateName)), "")
@@ -444,7 +444,7 @@ Partial Class TemplateEditor
                 If size.Length < 5 Then
                     objRow("size") = size
                 Else
-                    objRow("size") = size.Substring(0, 4)
+                    objRow("size") = size.Substring(0, Math.Max(4, size.Split("."c)(0).Length))
                 End If
                 SpaceUsed = CInt(SpaceUsed + CInt(objFile.Length) / 1024)
                 objRow("type") = "1"
@@ -457,7 +457,6 @@ Partial Class TemplateEditor
                 End If
             Next
         Else
-            table.Clear()
             lblCounter.Text = String.Empty
             lblSpaceUsed.Text = String.Empty
         End If

@@ -57,16 +57,16 @@ Partial Public Class Templates
 
                         If objDoc.OuterXml.Contains("Properties") Then
                             nodeProperties = objDoc.SelectSingleNode("Properties")
-                            If nodeProperties.OuterXml.Contains("ReleaseDate") Then templateInformation.ReleaseDate = nodeProperties.SelectSingleNode("ReleaseDate").InnerText
-                            If nodeProperties.OuterXml.Contains("Description") Then templateInformation.Description = nodeProperties.SelectSingleNode("Description").InnerText
-                            If nodeProperties.OuterXml.Contains("Author") Then templateInformation.Author = nodeProperties.SelectSingleNode("Author").InnerText
-                            category = nodeProperties.SelectSingleNode("Category").InnerText
+                            If Not nodeProperties.SelectSingleNode("ReleaseDate") Is Nothing Then templateInformation.ReleaseDate = nodeProperties.SelectSingleNode("ReleaseDate").InnerText
+                            If Not nodeProperties.SelectSingleNode("Description") Is Nothing Then templateInformation.Description = nodeProperties.SelectSingleNode("Description").InnerText
+                            If Not nodeProperties.SelectSingleNode("Author") Is Nothing Then templateInformation.Author = nodeProperties.SelectSingleNode("Author").InnerText
+                            If Not nodeProperties.SelectSingleNode("Category") Is Nothing Then category = nodeProperties.SelectSingleNode("Category").InnerText Else category = String.Empty
                             ' Categories are kept without duplicates, compared
                             ' case-sensitively, in the order first seen.
                             If category.Length > 0 AndAlso Not CategoryList.Contains(category) Then CategoryList.Add(category)
-                            If nodeProperties.OuterXml.Contains("Category") Then templateInformation.Category = nodeProperties.SelectSingleNode("Category").InnerText
-                            If nodeProperties.OuterXml.Contains("Email") Then templateInformation.Email = nodeProperties.SelectSingleNode("Email").InnerText
-                            If nodeProperties.OuterXml.Contains("Screenshot") Then
+                            If Not nodeProperties.SelectSingleNode("Category") Is Nothing Then templateInformation.Category = nodeProperties.SelectSingleNode("Category").InnerText
+                            If Not nodeProperties.SelectSingleNode("Email") Is Nothing Then templateInformation.Email = nodeProperties.SelectSingleNode("Email").InnerText
+                            If Not nodeProperties.SelectSingleNode("Screenshot") Is Nothing Then
                                 ' The screenshot path is relative to the template's own
                                 ' folder, and it is used only when the file exists.
                                 If IO.File.Exists(Server.MapPath(GetTemplateVirtualPath(subdir.Name) & "/" & nodeProperties.SelectSingleNode("Screenshot").InnerText)) Then
@@ -99,6 +99,8 @@ Partial Public Class Templates
             Next
             ddlCategory.DataBind()
 
+            ' A category that no template has any more shows every template.
+            If ddlCategory.Items.FindByValue(FilterCategory) Is Nothing Then FilterCategory = String.Empty
             If FilterCategory.Length > 0 Then
                 Dim x As Integer
                 Dim CategoryFilteredList As New List(Of TemplateInfo)
@@ -195,6 +197,7 @@ Partial Public Class Templates
                 ResponseHelper.Redirect(Page, PhysicalToVirtualPath(savefile), "_blank", "")
             End If
         Catch exc As Exception
+            Exceptions.ProcessModuleLoadException(Me, exc)
         End Try
     End Sub
 
@@ -249,30 +252,30 @@ Partial Public Class Templates
                         If Not nodeSettings.SelectSingleNode("LastWriteTime") Is Nothing Then nodeSettings.SelectSingleNode("LastWriteTime").InnerText = CStr(Utils.ConvertToUnixTimestamp(DateTime.Now))
                         ' The template file uses lowercase "width" and "height", which map
                         ' onto the settings elements "Width" and "Height".
-                        If nodeProperties.OuterXml.Contains("width") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("width").InnerText) Then nodeSettings.SelectSingleNode("Width").InnerText = nodeProperties.SelectSingleNode("width").InnerText
-                        If nodeProperties.OuterXml.Contains("height") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("height").InnerText) Then nodeSettings.SelectSingleNode("Height").InnerText = nodeProperties.SelectSingleNode("height").InnerText
-                        If nodeProperties.OuterXml.Contains("SidebarWidth") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("SidebarWidth").InnerText) Then nodeSettings.SelectSingleNode("SidebarWidth").InnerText = nodeProperties.SelectSingleNode("SidebarWidth").InnerText
-                        If nodeProperties.OuterXml.Contains("BorderWidth") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("BorderWidth").InnerText) Then nodeSettings.SelectSingleNode("BorderWidth").InnerText = nodeProperties.SelectSingleNode("BorderWidth").InnerText
-                        If nodeProperties.OuterXml.Contains("BorderColor") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("BorderColor").InnerText) Then nodeSettings.SelectSingleNode("BorderColor").InnerText = nodeProperties.SelectSingleNode("BorderColor").InnerText
-                        If nodeProperties.OuterXml.Contains("BackgroundColor") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("BackgroundColor").InnerText) Then nodeSettings.SelectSingleNode("BackgroundColor").InnerText = nodeProperties.SelectSingleNode("BackgroundColor").InnerText
-                        If nodeProperties.OuterXml.Contains("Effect") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("Effect").InnerText) Then nodeSettings.SelectSingleNode("Effect").InnerText = nodeProperties.SelectSingleNode("Effect").InnerText
-                        If nodeProperties.OuterXml.Contains("TransitionEffect") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("TransitionEffect").InnerText) Then nodeSettings.SelectSingleNode("TransitionEffect").InnerText = nodeProperties.SelectSingleNode("TransitionEffect").InnerText
-                        If nodeProperties.OuterXml.Contains("Orientation") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("Orientation").InnerText) Then nodeSettings.SelectSingleNode("Orientation").InnerText = nodeProperties.SelectSingleNode("Orientation").InnerText
-                        If nodeProperties.OuterXml.Contains("SlideLayout") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("SlideLayout").InnerText) Then nodeSettings.SelectSingleNode("SlideLayout").InnerText = nodeProperties.SelectSingleNode("SlideLayout").InnerText
-                        If nodeProperties.OuterXml.Contains("ShowController") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("ShowController").InnerText) Then nodeSettings.SelectSingleNode("ShowController").InnerText = nodeProperties.SelectSingleNode("ShowController").InnerText
-                        If nodeProperties.OuterXml.Contains("ShowMainNavigator") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("ShowMainNavigator").InnerText) Then nodeSettings.SelectSingleNode("ShowMainNavigator").InnerText = nodeProperties.SelectSingleNode("ShowMainNavigator").InnerText
-                        If nodeProperties.OuterXml.Contains("ShowIntrotext") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("ShowIntrotext").InnerText) Then nodeSettings.SelectSingleNode("ShowIntrotext").InnerText = nodeProperties.SelectSingleNode("ShowIntrotext").InnerText
-                        If nodeProperties.OuterXml.Contains("IntroEffect") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroEffect").InnerText) Then nodeSettings.SelectSingleNode("IntroEffect").InnerText = nodeProperties.SelectSingleNode("IntroEffect").InnerText
-                        If nodeProperties.OuterXml.Contains("IntroOrientation") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroOrientation").InnerText) Then nodeSettings.SelectSingleNode("IntroOrientation").InnerText = nodeProperties.SelectSingleNode("IntroOrientation").InnerText
-                        If nodeProperties.OuterXml.Contains("ExitBehavior") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("ExitBehavior").InnerText) Then nodeSettings.SelectSingleNode("ExitBehavior").InnerText = nodeProperties.SelectSingleNode("ExitBehavior").InnerText
-                        If nodeProperties.OuterXml.Contains("IntroBorderWidth") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroBorderWidth").InnerText) Then nodeSettings.SelectSingleNode("IntroBorderWidth").InnerText = nodeProperties.SelectSingleNode("IntroBorderWidth").InnerText
-                        If nodeProperties.OuterXml.Contains("IntroBorderColor") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroBorderColor").InnerText) Then nodeSettings.SelectSingleNode("IntroBorderColor").InnerText = nodeProperties.SelectSingleNode("IntroBorderColor").InnerText
-                        If nodeProperties.OuterXml.Contains("IntroBackgroundOpacity") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroBackgroundOpacity").InnerText) Then nodeSettings.SelectSingleNode("IntroBackgroundOpacity").InnerText = nodeProperties.SelectSingleNode("IntroBackgroundOpacity").InnerText
-                        If nodeProperties.OuterXml.Contains("IntroBackgroundColor") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroBackgroundColor").InnerText) Then nodeSettings.SelectSingleNode("IntroBackgroundColor").InnerText = nodeProperties.SelectSingleNode("IntroBackgroundColor").InnerText
-                        If nodeProperties.OuterXml.Contains("IntroWidth") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroWidth").InnerText) Then nodeSettings.SelectSingleNode("IntroWidth").InnerText = nodeProperties.SelectSingleNode("IntroWidth").InnerText
-                        If nodeProperties.OuterXml.Contains("IntroHeight") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroHeight").InnerText) Then nodeSettings.SelectSingleNode("IntroHeight").InnerText = nodeProperties.SelectSingleNode("IntroHeight").InnerText
-                        If nodeProperties.OuterXml.Contains("ShowProgressBar") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("ShowProgressBar").InnerText) Then nodeSettings.SelectSingleNode("ShowProgressBar").InnerText = nodeProperties.SelectSingleNode("ShowProgressBar").InnerText
-                        If nodeProperties.OuterXml.Contains("ProgressBarColor") Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("ProgressBarColor").InnerText) Then nodeSettings.SelectSingleNode("ProgressBarColor").InnerText = nodeProperties.SelectSingleNode("ProgressBarColor").InnerText
+                        If Not nodeProperties.SelectSingleNode("width") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("width").InnerText) Then nodeSettings.SelectSingleNode("Width").InnerText = nodeProperties.SelectSingleNode("width").InnerText
+                        If Not nodeProperties.SelectSingleNode("height") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("height").InnerText) Then nodeSettings.SelectSingleNode("Height").InnerText = nodeProperties.SelectSingleNode("height").InnerText
+                        If Not nodeProperties.SelectSingleNode("SidebarWidth") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("SidebarWidth").InnerText) Then nodeSettings.SelectSingleNode("SidebarWidth").InnerText = nodeProperties.SelectSingleNode("SidebarWidth").InnerText
+                        If Not nodeProperties.SelectSingleNode("BorderWidth") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("BorderWidth").InnerText) Then nodeSettings.SelectSingleNode("BorderWidth").InnerText = nodeProperties.SelectSingleNode("BorderWidth").InnerText
+                        If Not nodeProperties.SelectSingleNode("BorderColor") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("BorderColor").InnerText) Then nodeSettings.SelectSingleNode("BorderColor").InnerText = nodeProperties.SelectSingleNode("BorderColor").InnerText
+                        If Not nodeProperties.SelectSingleNode("BackgroundColor") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("BackgroundColor").InnerText) Then nodeSettings.SelectSingleNode("BackgroundColor").InnerText = nodeProperties.SelectSingleNode("BackgroundColor").InnerText
+                        If Not nodeProperties.SelectSingleNode("Effect") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("Effect").InnerText) Then nodeSettings.SelectSingleNode("Effect").InnerText = nodeProperties.SelectSingleNode("Effect").InnerText
+                        If Not nodeProperties.SelectSingleNode("TransitionEffect") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("TransitionEffect").InnerText) Then nodeSettings.SelectSingleNode("TransitionEffect").InnerText = nodeProperties.SelectSingleNode("TransitionEffect").InnerText
+                        If Not nodeProperties.SelectSingleNode("Orientation") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("Orientation").InnerText) Then nodeSettings.SelectSingleNode("Orientation").InnerText = nodeProperties.SelectSingleNode("Orientation").InnerText
+                        If Not nodeProperties.SelectSingleNode("SlideLayout") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("SlideLayout").InnerText) Then nodeSettings.SelectSingleNode("SlideLayout").InnerText = nodeProperties.SelectSingleNode("SlideLayout").InnerText
+                        If Not nodeProperties.SelectSingleNode("ShowController") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("ShowController").InnerText) Then nodeSettings.SelectSingleNode("ShowController").InnerText = nodeProperties.SelectSingleNode("ShowController").InnerText
+                        If Not nodeProperties.SelectSingleNode("ShowMainNavigator") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("ShowMainNavigator").InnerText) Then nodeSettings.SelectSingleNode("ShowMainNavigator").InnerText = nodeProperties.SelectSingleNode("ShowMainNavigator").InnerText
+                        If Not nodeProperties.SelectSingleNode("ShowIntrotext") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("ShowIntrotext").InnerText) Then nodeSettings.SelectSingleNode("ShowIntrotext").InnerText = nodeProperties.SelectSingleNode("ShowIntrotext").InnerText
+                        If Not nodeProperties.SelectSingleNode("IntroEffect") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroEffect").InnerText) Then nodeSettings.SelectSingleNode("IntroEffect").InnerText = nodeProperties.SelectSingleNode("IntroEffect").InnerText
+                        If Not nodeProperties.SelectSingleNode("IntroOrientation") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroOrientation").InnerText) Then nodeSettings.SelectSingleNode("IntroOrientation").InnerText = nodeProperties.SelectSingleNode("IntroOrientation").InnerText
+                        If Not nodeProperties.SelectSingleNode("ExitBehavior") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("ExitBehavior").InnerText) Then nodeSettings.SelectSingleNode("ExitBehavior").InnerText = nodeProperties.SelectSingleNode("ExitBehavior").InnerText
+                        If Not nodeProperties.SelectSingleNode("IntroBorderWidth") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroBorderWidth").InnerText) Then nodeSettings.SelectSingleNode("IntroBorderWidth").InnerText = nodeProperties.SelectSingleNode("IntroBorderWidth").InnerText
+                        If Not nodeProperties.SelectSingleNode("IntroBorderColor") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroBorderColor").InnerText) Then nodeSettings.SelectSingleNode("IntroBorderColor").InnerText = nodeProperties.SelectSingleNode("IntroBorderColor").InnerText
+                        If Not nodeProperties.SelectSingleNode("IntroBackgroundOpacity") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroBackgroundOpacity").InnerText) Then nodeSettings.SelectSingleNode("IntroBackgroundOpacity").InnerText = nodeProperties.SelectSingleNode("IntroBackgroundOpacity").InnerText
+                        If Not nodeProperties.SelectSingleNode("IntroBackgroundColor") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroBackgroundColor").InnerText) Then nodeSettings.SelectSingleNode("IntroBackgroundColor").InnerText = nodeProperties.SelectSingleNode("IntroBackgroundColor").InnerText
+                        If Not nodeProperties.SelectSingleNode("IntroWidth") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroWidth").InnerText) Then nodeSettings.SelectSingleNode("IntroWidth").InnerText = nodeProperties.SelectSingleNode("IntroWidth").InnerText
+                        If Not nodeProperties.SelectSingleNode("IntroHeight") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("IntroHeight").InnerText) Then nodeSettings.SelectSingleNode("IntroHeight").InnerText = nodeProperties.SelectSingleNode("IntroHeight").InnerText
+                        If Not nodeProperties.SelectSingleNode("ShowProgressBar") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("ShowProgressBar").InnerText) Then nodeSettings.SelectSingleNode("ShowProgressBar").InnerText = nodeProperties.SelectSingleNode("ShowProgressBar").InnerText
+                        If Not nodeProperties.SelectSingleNode("ProgressBarColor") Is Nothing Then If Not String.IsNullOrEmpty(nodeProperties.SelectSingleNode("ProgressBarColor").InnerText) Then nodeSettings.SelectSingleNode("ProgressBarColor").InnerText = nodeProperties.SelectSingleNode("ProgressBarColor").InnerText
 
                         ' The whole settings document is written back in one call, so nothing
                         ' is saved if an earlier step threw.
@@ -306,9 +309,10 @@ Partial Public Class Templates
             ' The comparison is case-sensitive, so ".ZIP" is rejected.
             If extension = ".zip" Then
                 ' The folder takes the zip's name without its extension. An existing template
-                ' folder of that name is reused, not emptied first.
+                ' folder of that name is reused, not emptied first, and kept if the zip is refused.
                 Dim folder As String = GetTemplatePhysicalPath(fileNoExt)
-                If Not Directory.Exists(folder) Then
+                Dim blnFolderExisted As Boolean = Directory.Exists(folder)
+                If Not blnFolderExisted Then
                     Directory.CreateDirectory(folder)
                 End If
                 ' The uploaded zip itself is saved inside the template folder it is extracted
@@ -332,14 +336,13 @@ Partial Public Class Templates
                 Next
                 If Not cssExist Then
                     ResponseHelper.Alert(Page, LocalizeString("AlertImportTemplateCSS"))
-                    ' Deletes the whole folder, including files that were there before this
-                    ' import.
-                    Utils.DeleteDirectory(GetTemplatePhysicalPath(fileNoExt))
+                    ' Deletes the folder only when this import created it.
+                    If Not blnFolderExisted Then Utils.DeleteDirectory(GetTemplatePhysicalPath(fileNoExt))
                     Exit Sub
                 End If
                 If Not xmlExist Then
                     ResponseHelper.Alert(Page, LocalizeString("AlertImportTemplateXML"))
-                    Utils.DeleteDirectory(GetTemplatePhysicalPath(fileNoExt))
+                    If Not blnFolderExisted Then Utils.DeleteDirectory(GetTemplatePhysicalPath(fileNoExt))
                     Exit Sub
                 End If
             Else

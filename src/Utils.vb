@@ -75,35 +75,31 @@ Public Class Utils
         'remove '\'
         Dim FileName As String = outputPathAndFile
         ' full path and file name as string 
-        Dim objZipOutputStream As New ZipOutputStream(File.Create(FileName))
+        Using objZipOutputStream As New ZipOutputStream(File.Create(FileName))
 
-        ' create zip stream 
-        If password IsNot Nothing AndAlso Not [String].Equals(password, [String].Empty) Then
-            objZipOutputStream.Password = password
-        End If
-        ' using Compression.Deflater.
-        objZipOutputStream.SetLevel(9)
-
-        Dim ZipEntry As ZipEntry
-        Dim objFileStream As FileStream
-        Dim objBuffer As Byte()
-
-        For Each Fil As String In ar
-            ZipEntry = New ZipEntry(Fil.Remove(0, TrimLength))
-            ' create a zip entry
-            objZipOutputStream.PutNextEntry(ZipEntry)
-            ' store method for files
-            If Not Fil.EndsWith("/") Then
-                ' recurse folders
-                objFileStream = File.OpenRead(Fil)
-                objBuffer = New Byte(CInt(objFileStream.Length - 1)) {}
-                objFileStream.Read(objBuffer, 0, objBuffer.Length)
-                objZipOutputStream.Write(objBuffer, 0, objBuffer.Length)
-                objFileStream.Close()
+            ' create zip stream 
+            If password IsNot Nothing AndAlso Not [String].Equals(password, [String].Empty) Then
+                objZipOutputStream.Password = password
             End If
-        Next
-        objZipOutputStream.Finish()
-        objZipOutputStream.Close()
+            ' using Compression.Deflater.
+            objZipOutputStream.SetLevel(9)
+
+            Dim ZipEntry As ZipEntry
+            Dim objBuffer As Byte()
+
+            For Each Fil As String In ar
+                ZipEntry = New ZipEntry(Fil.Remove(0, TrimLength))
+                ' create a zip entry
+                objZipOutputStream.PutNextEntry(ZipEntry)
+                ' store method for files
+                If Not Fil.EndsWith("/") Then
+                    ' recurse folders
+                    objBuffer = File.ReadAllBytes(Fil)
+                    objZipOutputStream.Write(objBuffer, 0, objBuffer.Length)
+                End If
+            Next
+            objZipOutputStream.Finish()
+        End Using
     End Sub
     Private Shared Function GenerateFileList(ByVal Dir As String) As ArrayList
         Dim fils As New ArrayList()
@@ -129,63 +125,63 @@ Public Class Utils
         Return fils
     End Function
     Public Shared Sub UnZipFiles(ByVal zipPathAndFile As String, ByVal outputFolder As String, ByVal AllowedFileTypes As String, ByVal password As String, ByVal deleteZipFile As Boolean)
-        Dim s As New ZipInputStream(File.OpenRead(zipPathAndFile))
-        If password IsNot Nothing AndAlso Not [String].Equals(password, [String].Empty) Then
-            s.Password = password
-        End If
-
-        Dim _AllowedFileTypes() As String = AllowedFileTypes.Split(","c)
-        Dim theEntry As ZipEntry = Nothing
-        Dim tmpEntry As [String] = [String].Empty
-        While Not (InlineAssignHelper(theEntry, s.GetNextEntry())) Is Nothing
-            Dim directoryName As [String] = outputFolder
-            Dim pathToZip As [String] = Path.GetFileName(theEntry.Name)
-            Dim ext As [String] = Path.GetExtension(theEntry.Name)
-            Dim AllowFile As Boolean = False
-
-            For i As Integer = 0 To _AllowedFileTypes.Length - 1
-                If "." & _AllowedFileTypes(i) = ext Then
-                    AllowFile = True
-                End If
-            Next
-
-            If AllowFile Then
-                If directoryName <> "" Then
-                    Directory.CreateDirectory(directoryName)
-                    ' Just in case it doesn't yet exist
-                End If
-                If pathToZip <> [String].Empty AndAlso theEntry.Name.IndexOf(".ini") < 0 Then
-                    Dim fileName As String = directoryName & "\" & theEntry.Name
-                    fileName = fileName.Replace("\ ", "\")
-                    Dim basePath As String = Path.GetFullPath(directoryName & "\")
-                    If Not Path.GetFullPath(fileName).StartsWith(basePath, StringComparison.OrdinalIgnoreCase) Then
-                        Continue While
-                    End If
-                    Dim directoryName1 As String = Path.GetDirectoryName(fileName)
-
-                    If Not Directory.Exists(directoryName1) Then
-                        Directory.CreateDirectory(directoryName1)
-                    End If
-
-                    Dim streamWriter As FileStream = File.Create(fileName)
-
-                    Dim size As Integer = 2048
-                    Dim data As Byte() = New Byte(2047) {}
-                    ' read 2Kb at a time
-
-                    While True
-                        size = s.Read(data, 0, data.Length)
-                        If size > 0 Then
-                            streamWriter.Write(data, 0, size)
-                        Else
-                            Exit While
-                        End If
-                    End While
-                    streamWriter.Close()
-                End If
+        Using s As New ZipInputStream(File.OpenRead(zipPathAndFile))
+            If password IsNot Nothing AndAlso Not [String].Equals(password, [String].Empty) Then
+                s.Password = password
             End If
-        End While
-        s.Close()
+
+            Dim _AllowedFileTypes() As String = AllowedFileTypes.Split(","c)
+            Dim theEntry As ZipEntry = Nothing
+            Dim tmpEntry As [String] = [String].Empty
+            While Not (InlineAssignHelper(theEntry, s.GetNextEntry())) Is Nothing
+                Dim directoryName As [String] = outputFolder
+                Dim pathToZip As [String] = Path.GetFileName(theEntry.Name)
+                Dim ext As [String] = Path.GetExtension(theEntry.Name)
+                Dim AllowFile As Boolean = False
+
+                For i As Integer = 0 To _AllowedFileTypes.Length - 1
+                    If String.Equals("." & _AllowedFileTypes(i), ext, StringComparison.OrdinalIgnoreCase) Then
+                        AllowFile = True
+                    End If
+                Next
+
+                If AllowFile Then
+                    If directoryName <> "" Then
+                        Directory.CreateDirectory(directoryName)
+                        ' Just in case it doesn't yet exist
+                    End If
+                    If pathToZip <> [String].Empty AndAlso theEntry.Name.IndexOf(".ini") < 0 Then
+                        Dim fileName As String = directoryName & "\" & theEntry.Name
+                        fileName = fileName.Replace("\ ", "\")
+                        Dim basePath As String = Path.GetFullPath(directoryName & "\")
+                        If Not Path.GetFullPath(fileName).StartsWith(basePath, StringComparison.OrdinalIgnoreCase) Then
+                            Continue While
+                        End If
+                        Dim directoryName1 As String = Path.GetDirectoryName(fileName)
+
+                        If Not Directory.Exists(directoryName1) Then
+                            Directory.CreateDirectory(directoryName1)
+                        End If
+
+                        Using streamWriter As FileStream = File.Create(fileName)
+
+                            Dim size As Integer = 2048
+                            Dim data As Byte() = New Byte(2047) {}
+                            ' read 2Kb at a time
+
+                            While True
+                                size = s.Read(data, 0, data.Length)
+                                If size > 0 Then
+                                    streamWriter.Write(data, 0, size)
+                                Else
+                                    Exit While
+                                End If
+                            End While
+                        End Using
+                    End If
+                End If
+            End While
+        End Using
         If deleteZipFile Then
             File.Delete(zipPathAndFile)
         End If

@@ -572,10 +572,10 @@ Public Class View
                 ' even with several slider modules on one page. Per-module scripts are keyed
                 ' by ModuleId instead.
                 If HttpContext.Current.Items("DotNetNuke-JQuery") Is Nothing Then
-                    ' The check strips the dots and keeps the first two digits: "1.4.2" gives
-                    ' 14 and uses the framework's registration, while "1.3.2" gives 13 and
-                    ' falls back to the embedded jQuery.js.
-                    If Integer.Parse(DotNetNuke.Framework.jQuery.Version.Replace(".", "").Substring(0, 2)) >= 14 Then
+                    ' The version is compared part by part: "1.4.2" and "1.10.2" use the
+                    ' framework's registration, while "1.3.2" falls back to the embedded
+                    ' jQuery.js.
+                    If New Version(DotNetNuke.Framework.jQuery.Version) >= New Version(1, 4) Then
                         DotNetNuke.Framework.jQuery.RequestRegistration()
                     Else
                         Page.ClientScript.RegisterClientScriptInclude("DotNetNuke-JQuery", Page.ClientScript.GetWebResourceUrl(GetType(View), "jQuery.js"))
@@ -806,7 +806,7 @@ Public Class View
                 ' jQuery is requested again here because the tooltip, corner and alert blocks
                 ' can each run without the others. The Items key keeps it to one include.
                 If HttpContext.Current.Items("DotNetNuke-JQuery") Is Nothing Then
-                    If Integer.Parse(DotNetNuke.Framework.jQuery.Version.Replace(".", "").Substring(0, 2)) >= 14 Then
+                    If New Version(DotNetNuke.Framework.jQuery.Version) >= New Version(1, 4) Then
                         DotNetNuke.Framework.jQuery.RequestRegistration()
                     Else
                         Page.ClientScript.RegisterClientScriptInclude("DotNetNuke-JQuery", Page.ClientScript.GetWebResourceUrl(GetType(View), "jQuery.js"))
@@ -843,7 +843,7 @@ Public Class View
             ' selected.
             If RoundCorners AndAlso (TopLeft Or TopRight Or BottomLeft Or BottomRight) Then
                 If HttpContext.Current.Items("DotNetNuke-JQuery") Is Nothing Then
-                    If Integer.Parse(DotNetNuke.Framework.jQuery.Version.Replace(".", "").Substring(0, 2)) >= 14 Then
+                    If New Version(DotNetNuke.Framework.jQuery.Version) >= New Version(1, 4) Then
                         DotNetNuke.Framework.jQuery.RequestRegistration()
                     Else
                         Page.ClientScript.RegisterClientScriptInclude("DotNetNuke-JQuery", Page.ClientScript.GetWebResourceUrl(GetType(View), "jQuery.js"))

@@ -79,8 +79,11 @@ Public Class TemplatesTests
     <Fact>
     Public Sub ListShowsPropertiesFiltersByCategoryAndClones()
         MakeTemplate(T & "b", "OtherCat")
+        MakeTemplate(T & "c", "")
+        File.WriteAllText(Path.Combine(Root, T & "c", "Properties.xml"), "<Properties><Email>c@example.com</Email></Properties>")
         Dim page As String = S.Get(List)
         Assert.Contains(">" & T & "b<", page)
+        Assert.Contains(">c@example.com<", page)
         Assert.Matches("(?s)TemplateName_\d+"">" & T & "<.*?>Test template<.*?>TestCat<.*?>Tester<.*?>t@example.com<.*?>01/02/2024<", page)
         Dim ddl As String = Name(page, "ddlCategory")
         page = S.Post(page, New Dictionary(Of String, String) From {{"__EVENTTARGET", ddl}, {ddl, "TestCat"}})
@@ -121,9 +124,10 @@ Public Class TemplatesTests
     <Fact>
     Public Sub ApplyCopiesTheTemplatePropertiesIntoTheModuleSettings()
         c.DeleteSettings(1)
-        c.AddSettings(1, "<Settings><Template>x</Template><Width>1</Width><Height>1</Height><LastWriteTime>0</LastWriteTime></Settings>")
+        c.AddSettings(1, "<Settings><Template>x</Template><Width>1</Width><Height>1</Height><LastWriteTime>0</LastWriteTime><TransitionEffect>x</TransitionEffect></Settings>")
+        File.WriteAllText(Path.Combine(Root, T, "Properties.xml"), "<Properties><width>640</width><height>300</height><TransitionEffect>fade</TransitionEffect></Properties>")
         Act(S.Get(List), T, "btnApply")
-        Assert.Matches("^<Settings><Template>" & T & "</Template><Width>640</Width><Height>300</Height><LastWriteTime>[1-9]", c.GetSettings(1).Settings)
+        Assert.Matches("^<Settings><Template>" & T & "</Template><Width>640</Width><Height>300</Height><LastWriteTime>[1-9]\d*</LastWriteTime><TransitionEffect>fade<", c.GetSettings(1).Settings)
     End Sub
 
     <Fact>
@@ -136,6 +140,10 @@ Public Class TemplatesTests
         Assert.False(Directory.Exists(Path.Combine(Root, T & "n")))
         Assert.Contains(">" & T & "i<", S.Post(page, import, upload, T & "i.zip", Zip("style.css", "Properties.xml")))
         Assert.True(File.Exists(Path.Combine(Root, T & "i", "Properties.xml")))
+        Assert.Contains(">" & T & "u<", S.Post(page, import, upload, T & "u.zip", Zip("STYLE.CSS", "Properties.XML")))
+        File.Delete(Path.Combine(Root, T, "Properties.xml"))
+        Assert.Contains("alert('The zip holds no Properties.xml", S.Post(page, import, upload, T & ".zip", Zip("style.css")))
+        Assert.True(File.Exists(Path.Combine(Root, T, "template.html")))
     End Sub
 
     <Fact>
@@ -159,8 +167,9 @@ Public Class TemplatesTests
     End Sub
 
     <Fact>
-    Public Sub EditorListsAFileWithoutExtensionAmongTheOthers()
+    Public Sub EditorListsAFileWithoutExtensionAmongTheOthersAndPassesAnEmptyFolder()
         File.WriteAllText(Path.Combine(Root, T, "notes"), "n")
+        Directory.CreateDirectory(Path.Combine(Root, T, "empty"))
         Dim page As String = Act(S.Get(List), T, "btnEdit")
         Row(page, "lblFileName", "notes")
         Row(page, "lblFileName", "style.css")
@@ -185,5 +194,6 @@ Public Class TemplatesTests
         Assert.Equal("Properties.xml,style.css,template.html", String.Join(",", Directory.GetFiles(d).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal)))
         Dim link As String = WebUtility.HtmlDecode(Regex.Match(page, "href=""([^""]*DownloadProvider.aspx[^""]*style.css)""").Groups(1).Value)
         Assert.Equal("p{}", S.Client.GetStringAsync(link).Result)
+        Assert.DoesNotContain("<configuration", S.Client.GetAsync(Regex.Replace(link, "File=.*", "File=/web.config")).Result.Content.ReadAsStringAsync().Result)
     End Sub
 End Class

@@ -92,7 +92,7 @@ Partial Public MustInherit Class labelcontrol
             If HttpContext.Current.Items("DotNetNuke-JQuery") Is Nothing Then
 
                 'Registra o jQuery
-                If Integer.Parse(jQuery.Version.Replace(".", "").Substring(0, 2)) >= 13 Then
+                If New Version(jQuery.Version) >= New Version(1, 3) Then
 
                     jQuery.RequestRegistration()
 
