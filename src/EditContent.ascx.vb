@@ -141,7 +141,7 @@ Partial Public Class EditContent
 
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
         Try
-            If Not IsPostBack Then ctlUpload.Reload()
+            ctlUpload.Reload()
         Catch exc As Exception
             ProcessModuleLoadException(Me, exc)
         End Try

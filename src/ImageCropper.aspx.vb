@@ -78,12 +78,13 @@ Public Class ImageCropper
     ''' <remarks></remarks>
     Private Sub CropImage()
         Dim Buffer As Byte()
-        Dim iWidth As Integer = Convert.ToInt32(W.Value)
-        Dim iHeight As Integer = Convert.ToInt32(H.Value)
-        Dim iX As Integer = Convert.ToInt32(X.Value)
-        Dim iY As Integer = Convert.ToInt32(Y.Value)
+        Dim iWidth As Integer = Convert.ToInt32(Val(W.Value))
+        Dim iHeight As Integer = Convert.ToInt32(Val(H.Value))
+        Dim iX As Integer = Convert.ToInt32(Val(X.Value))
+        Dim iY As Integer = Convert.ToInt32(Val(Y.Value))
         Dim ImagePath As String = Nothing
 
+        ' Nothing is cropped without a selection (empty fields) or with one under 10 pixels.
         If (iWidth < 10 Or iHeight < 10) Then
             Exit Sub
         Else
@@ -98,6 +99,8 @@ Public Class ImageCropper
             ' Save to dist and load edit screen with new image
             Using stream As New MemoryStream(Buffer, 0, Buffer.Length)
                 stream.Write(Buffer, 0, Buffer.Length)
+                ' The image is read from the start of the stream that was just written.
+                stream.Position = 0
                 Using CroppedImage As System.Drawing.Image = System.Drawing.Image.FromStream(stream, True)
                     Dim CropPath As String = ImagePath
                     CroppedImage.Save(CropPath, CroppedImage.RawFormat)
@@ -182,7 +185,7 @@ Public Class ImageCropper
             If Not Page.IsPostBack Then
                 Dim objModules As New ModuleController
                 Dim objMInfo As ModuleInfo = objModules.GetModule(ModuleID, TabID)
-                If Security.Permissions.ModulePermissionController.HasModulePermission(objMInfo.ModulePermissions, "EDIT") Then
+                If objMInfo IsNot Nothing AndAlso Security.Permissions.ModulePermissionController.HasModulePermission(objMInfo.ModulePermissions, "EDIT") Then
                     LoadImage()
                 Else
                     Response.Write("You are not allowed to view content of this page.")
@@ -201,7 +204,10 @@ Public Class ImageCropper
     ''' <remarks></remarks>
     Protected Sub cmdCrop_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCrop.Click
         Try
-            If Page.IsValid Then
+            ' Only editors of the module may crop, on a postback as on the first load.
+            Dim objModules As New ModuleController
+            Dim objMInfo As ModuleInfo = objModules.GetModule(ModuleID, TabID)
+            If Page.IsValid AndAlso objMInfo IsNot Nothing AndAlso Security.Permissions.ModulePermissionController.HasModulePermission(objMInfo.ModulePermissions, "EDIT") Then
                 CropImage()
             End If
         Catch ex As Exception

@@ -227,9 +227,13 @@ Partial Public Class ImagePicker
     ''' <remarks></remarks>
     Protected Sub upload_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles upload.Click
         Try
+            ' Only editors of the module may upload, on a postback as on the first load.
+            Dim objModules As New ModuleController
+            Dim objMInfo As ModuleInfo = objModules.GetModule(ModuleID, TabID)
+            If objMInfo Is Nothing OrElse Not Security.Permissions.ModulePermissionController.HasModulePermission(objMInfo.ModulePermissions, "EDIT") Then Return
             If Not fuUploadFile.HasFile Then Return
-            'Get Upload filename
-            Dim UploadFileName As String = System.IO.Path.GetFileName(fuUploadFile.PostedFile.FileName)
+            'Get Upload filename, decoded before its folder and extension are taken off
+            Dim UploadFileName As String = System.IO.Path.GetFileName(Server.UrlDecode(fuUploadFile.PostedFile.FileName))
             'Get File Extension
             Dim UploadFileExt As String = System.IO.Path.GetExtension(UploadFileName)
             'Get Upload Path
@@ -241,7 +245,7 @@ Partial Public Class ImagePicker
             Select Case UploadFileExt.ToLower
                 Case ".jpg", ".jpeg", ".gif", ".bmp", ".png", ".tif", ".flv", ".mp3", ".mp4", ".acc"
                     'Save upload file
-                    fuUploadFile.PostedFile.SaveAs(UploadPath & "\" & Server.UrlDecode(UploadFileName))
+                    fuUploadFile.PostedFile.SaveAs(UploadPath & "\" & UploadFileName)
                 Case Else
                     Exit Sub
             End Select

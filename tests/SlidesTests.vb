@@ -63,6 +63,7 @@ Public Class SlidesTests
         For Each entry As String() In {({"abc", "Enter a whole number."}), ({"", "Enter the order."}), ({"99999999999", "Enter a whole number from"})}
             Dim page As String = Save(New Site("admin"), Panel & "EditContent", New Dictionary(Of String, String) From {{"txtTitle", "X"}, {"txtSortOrder", entry(0)}})
             Assert.Matches("<span id=""[^""]*valSortOrder\w*""(?![^>]*display:none)[^>]*>" & Regex.Escape(entry(1)), page)
+            Assert.Matches("function onSelect(\w+)[\s\S]*function LoadUploadVariables_\1\(\)[\s\S]*LoadUploadVariables_\1\(\);", page)
         Next
         Assert.Empty(c.ListSlides(1, "", 0, 10, False, True))
     End Sub
@@ -86,10 +87,15 @@ Public Class SlidesTests
     Public Sub PickerUploadsImagesAndRefusesOtherFiles()
         Dim s As New Site("admin")
         Dim page As String = s.Get(Picker & "image")
-        For Each f As String In {"up.png", "up.aspx"}
+        For Each f As String In {"up.png", "up.aspx", "up%2Ejpg"}
             s.Post(page, New Dictionary(Of String, String) From {{"__EVENTTARGET", "upload"}}, "fuUploadFile", f, {1})
         Next
+        Dim u As New Site("user")
+        u.Get(Picker & "image")
+        u.Post(page, New Dictionary(Of String, String) From {{"__EVENTTARGET", "upload"}}, "fuUploadFile", "user.png", {1})
         Assert.True(File.Exists(Path.Combine(Home, "up.png")))
+        Assert.True(File.Exists(Path.Combine(Home, "up.jpg")))
+        Assert.False(File.Exists(Path.Combine(Home, "user.png")))
         Assert.False(File.Exists(Path.Combine(Home, "up.aspx")))
     End Sub
 
@@ -107,6 +113,8 @@ Public Class SlidesTests
             Dim page As String = s.Get("DesktopModules/DreamSlider/ImageCropper.aspx?PortalID=0&TabID=1&ModuleID=1&Path=" & p)
             s.Post(page, New Dictionary(Of String, String) From {{"X", "10"}, {"Y", "20"}, {"W", "50"}, {"H", "40"}, {"__EVENTTARGET", "cmdCrop"}})
         Next
+        Dim u As New Site("user")
+        u.Post(u.Get("DesktopModules/DreamSlider/ImageCropper.aspx?PortalID=0&TabID=1&ModuleID=1&Path=/Portals/0/crop.png"), New Dictionary(Of String, String) From {{"X", "0"}, {"Y", "0"}, {"W", "20"}, {"H", "20"}, {"__EVENTTARGET", "cmdCrop"}})
         Using a As New Bitmap(inside), b As New Bitmap(outside)
             Assert.Equal(New Size(50, 40), a.Size)
             Assert.Equal(Color.Red.ToArgb, a.GetPixel(25, 20).ToArgb)

@@ -98,7 +98,7 @@ Namespace UI.Controls
                 Return _OnAllComplete.Replace("[SCRIPT]", "")
             End Get
             Set(ByVal value As String)
-                _OnAllComplete = _OnAllComplete.Replace("[SCRIPT]", value)
+                _OnAllComplete = "function [FUNCTIONNAME](event, data) { " & value & " }"
             End Set
         End Property
 
@@ -107,7 +107,7 @@ Namespace UI.Controls
                 Return _OnComplete.Replace("[SCRIPT]", "")
             End Get
             Set(ByVal value As String)
-                _OnComplete = _OnComplete.Replace("[SCRIPT]", value)
+                _OnComplete = "function [FUNCTIONNAME](event, queueID, fileObj, response) { " & value & " }"
             End Set
         End Property
 
@@ -116,7 +116,7 @@ Namespace UI.Controls
                 Return _OnProgress.Replace("[SCRIPT]", "")
             End Get
             Set(ByVal value As String)
-                _OnProgress = _OnProgress.Replace("[SCRIPT]", value)
+                _OnProgress = "function [FUNCTIONNAME](event, queueID, fileObj, data) { " & value & "}"
             End Set
         End Property
 
@@ -125,7 +125,7 @@ Namespace UI.Controls
                 Return _OnSelect.Replace("[SCRIPT]", "")
             End Get
             Set(ByVal value As String)
-                _OnSelect = _OnSelect.Replace("[SCRIPT]", value)
+                _OnSelect = "function [FUNCTIONNAME](event, queueID, fileObj) { " & value & "}"
             End Set
         End Property
 
@@ -134,7 +134,7 @@ Namespace UI.Controls
                 Return _OnError.Replace("[SCRIPT]", "")
             End Get
             Set(ByVal value As String)
-                _OnError = _OnError.Replace("[SCRIPT]", value)
+                _OnError = "function [FUNCTIONNAME](event, queueID, fileObj, errorObj) { " & value & " }"
             End Set
         End Property
 
@@ -250,49 +250,46 @@ Namespace UI.Controls
                 Dim cancelImage As String = ResolveUrl("../../Resources/Uploadify/images/cancel.png")
                 Dim uploadHandler As String = ResolveUrl("../../Handlers/Upload.ashx")
 
-                'Register Script
-                If Not IsPostBack Then
-                    'Load Uploadify Script refrences
-                    Page.ClientScript.RegisterClientScriptInclude(GetType(Page), "LoadUploadify", Page.ResolveUrl(scriptsPath + "jquery.uploadify.js"))
-                    Page.ClientScript.RegisterClientScriptInclude(GetType(Page), "LoadUploadifySWF", Page.ResolveUrl(scriptsPath + "swfobject.js"))
+                'Register Script on every request: a postback's page carries only the scripts registered for it
+                'Load Uploadify Script refrences
+                Page.ClientScript.RegisterClientScriptInclude(GetType(Page), "LoadUploadify", Page.ResolveUrl(scriptsPath + "jquery.uploadify.js"))
+                Page.ClientScript.RegisterClientScriptInclude(GetType(Page), "LoadUploadifySWF", Page.ResolveUrl(scriptsPath + "swfobject.js"))
 
-                    'Load Stylesheet
-                    Page.ClientScript.RegisterClientScriptBlock(GetType(Page), "LoadUploadifyCSS", _
-                                                                "<link rel=""Stylesheet"" type=""text/css"" href=""" + Page.ResolveUrl(scriptsPath + "uploadify.css") + """ />")
+                'Load Stylesheet
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Page), "LoadUploadifyCSS", _
+                                                            "<link rel=""Stylesheet"" type=""text/css"" href=""" + Page.ResolveUrl(scriptsPath + "uploadify.css") + """ />")
 
-                    'Load Dynamic Scripts
-                    Page.ClientScript.RegisterClientScriptBlock(GetType(Page), "InitLoadScrpts" + ClientID, OnSelect.Replace("[FUNCTIONNAME]", "onSelect" + ClientID) + OnComplete.Replace("[FUNCTIONNAME]", "onComplete" + ClientID) + OnAllComplete.Replace("[FUNCTIONNAME]", "onAllComplete" + ClientID) + OnProgress.Replace("[FUNCTIONNAME]", "onProgress" + ClientID) + OnUploadError.Replace("[FUNCTIONNAME]", "onUploadError" + ClientID), True)
+                'Load Dynamic Scripts
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Page), "InitLoadScrpts" + ClientID, OnSelect.Replace("[FUNCTIONNAME]", "onSelect" + ClientID) + OnComplete.Replace("[FUNCTIONNAME]", "onComplete" + ClientID) + OnAllComplete.Replace("[FUNCTIONNAME]", "onAllComplete" + ClientID) + OnProgress.Replace("[FUNCTIONNAME]", "onProgress" + ClientID) + OnUploadError.Replace("[FUNCTIONNAME]", "onUploadError" + ClientID), True)
 
-                    'Declair path Variables (probably could be done within dynamic sript reference file).
-                    Dim uploadVarsScript As String = "function LoadUploadVariables_" + ClientID + "() { " + _
-                                                     "jQuery('#" + fileUpload.ClientID + "').uploadify({" + _
-                                                     "'uploader': '" + flashFile + "','cancelImg': '" + cancelImage + "',"
+                'Declair path Variables (probably could be done within dynamic sript reference file).
+                Dim uploadVarsScript As String = "function LoadUploadVariables_" + ClientID + "() { " + _
+                                                 "jQuery('#" + fileUpload.ClientID + "').uploadify({" + _
+                                                 "'uploader': '" + flashFile + "','cancelImg': '" + cancelImage + "',"
 
-                    Dim uploadScript As Object = uploadVarsScript + _
-                                        "'folder': '" + Folder + "'," + _
-                                        "'script': '" + uploadHandler + "'," + _
-                                        "'fileExt': '" + FileExt + "'," + _
-                                        "'fileDesc': '" + FileDesc + "'," + _
-                                        "'sizeLimit': '" + SizeLimit + "'," + _
-                                        "'scriptData': " + GenerateScriptData() + ","
+                Dim uploadScript As Object = uploadVarsScript + _
+                                    "'folder': '" + Folder + "'," + _
+                                    "'script': '" + uploadHandler + "'," + _
+                                    "'fileExt': '" + FileExt + "'," + _
+                                    "'fileDesc': '" + FileDesc + "'," + _
+                                    "'sizeLimit': '" + SizeLimit + "'," + _
+                                    "'scriptData': " + GenerateScriptData() + ","
 
-                    Dim initUploadScript As String = uploadScript & _
-                                                     "'buttonText': '" & ButtonText & "'," & _
-                                                     "'multi': true," & _
-                                                     "'auto': " & Auto.ToString.ToLower & "," & _
-                                                     "'width': " & Width.ToString & "," & _
-                                                     "'height': " & Height.ToString & "," & _
-                                                     "'onSelect': onSelect" & ClientID & "," & _
-                                                     "'onComplete': onComplete" & ClientID & "," & _
-                                                     "'onAllComplete': onAllComplete" & ClientID & "," & _
-                                                     "'onError': onUploadError" & ClientID & "," & _
-                                                     "'onProgress': onProgress" & ClientID & _
-                                                     "});" & _
-                                                     "}; "
+                Dim initUploadScript As String = uploadScript & _
+                                                 "'buttonText': '" & ButtonText & "'," & _
+                                                 "'multi': true," & _
+                                                 "'auto': " & Auto.ToString.ToLower & "," & _
+                                                 "'width': " & Width.ToString & "," & _
+                                                 "'height': " & Height.ToString & "," & _
+                                                 "'onSelect': onSelect" & ClientID & "," & _
+                                                 "'onComplete': onComplete" & ClientID & "," & _
+                                                 "'onAllComplete': onAllComplete" & ClientID & "," & _
+                                                 "'onError': onUploadError" & ClientID & "," & _
+                                                 "'onProgress': onProgress" & ClientID & _
+                                                 "});" & _
+                                                 "}; "
 
-                    ScriptManager.RegisterStartupScript(Page, GetType(Page), "InitLoadVars" + ClientID, initUploadScript, True)
-
-                End If
+                ScriptManager.RegisterStartupScript(Page, GetType(Page), "InitLoadVars" + ClientID, initUploadScript, True)
 
                 Dim FlashLink As String = Utils.GetModuleResource(ResolveUrl("../../App_LocalResources/ManageContent.ascx.resx"), "getflashplayer")
                 If String.IsNullOrEmpty(FlashLink) Then
