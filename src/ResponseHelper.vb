@@ -48,7 +48,9 @@ Public NotInheritable Class ResponseHelper
 
         Dim alert As String = "alert('{0}');"
 
-        alert = String.Format(alert, [Text])
+        ' The text is escaped for the single-quoted script string, so apostrophes and line breaks
+        ' in it do not break the script.
+        alert = String.Format(alert, HttpUtility.JavaScriptStringEncode([Text]))
         ' Likewise, only one alert per request.
         ScriptManager.RegisterStartupScript(Page, GetType(Page), "Alert", alert, True)
     End Sub

@@ -288,10 +288,10 @@ Public Class SlideController
                 writer.WriteElementString("MediaPlayer", objSlideInfo.MediaPlayer)
                 writer.WriteElementString("WrapModules", objSlideInfo.WrapModules.ToString())
                 ' Unset dates are left out rather than written as a sentinel. Minutes are the
-                ' finest unit, so seconds are lost on a round trip. ImportModule reads the
-                ' same pattern.
-                If Not Null.IsNull(objSlideInfo.StartDate) Then writer.WriteElementString("StartDate", String.Format("{0:MM/dd/yyyy HH:mm}", objSlideInfo.StartDate))
-                If Not Null.IsNull(objSlideInfo.EndDate) Then writer.WriteElementString("EndDate", String.Format("{0:MM/dd/yyyy HH:mm}", objSlideInfo.EndDate))
+                ' finest unit, so seconds are lost on a round trip. The text is written in the
+                ' invariant culture, the same pattern ImportModule reads.
+                If Not Null.IsNull(objSlideInfo.StartDate) Then writer.WriteElementString("StartDate", String.Format(CultureInfo.InvariantCulture, "{0:MM/dd/yyyy HH:mm}", objSlideInfo.StartDate))
+                If Not Null.IsNull(objSlideInfo.EndDate) Then writer.WriteElementString("EndDate", String.Format(CultureInfo.InvariantCulture, "{0:MM/dd/yyyy HH:mm}", objSlideInfo.EndDate))
                 ' Written as stored. ImportModule HTML-decodes this one field on the way back
                 ' in.
                 writer.WriteElementString("BreakLine", objSlideInfo.BreakLine)

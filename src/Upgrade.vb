@@ -84,7 +84,7 @@ Public Class Upgrade
         ' is overwritten.
         Dim NewLocation As String = OldLocation.ToLower.Replace("slideshow_photos", "slideshow")
 
-        NewLocation = NewLocation.ToLower.Replace(ImageName, "Images\")
+        NewLocation = NewLocation.ToLower.Replace(ImageName.ToLower, "Images\")
 
         If Not System.IO.Directory.Exists(NewLocation) Then
 
@@ -103,7 +103,7 @@ Public Class Upgrade
         ' For example, "slideshow_photos/a.jpg" is returned as "slideshow/Images/a.jpg".
         Path = Path.ToLower.Replace("slideshow_photos", "slideshow")
 
-        Path = Path.ToLower.Replace(ImageName, "Images/" & ImageName)
+        Path = Path.ToLower.Replace(ImageName.ToLower, "Images/" & ImageName)
 
         Return Path
 
@@ -125,7 +125,7 @@ Public Class Upgrade
 
                 strSerializer += "<iModule>"
                 strSerializer += "<TagName>" & objSlideInfo.iModules(i).TagName & "</TagName>"
-                strSerializer += "<ModuleTitle>" & objSlideInfo.iModules(i).ModuleTitle & "</ModuleTitle>"
+                strSerializer += "<ModuleTitle>" & HttpUtility.HtmlEncode(objSlideInfo.iModules(i).ModuleTitle) & "</ModuleTitle>"
                 strSerializer += "<ModuleId>" & CStr(objSlideInfo.iModules(i).ModuleId) & "</ModuleId>"
                 strSerializer += "<TabId>" & CStr(objSlideInfo.iModules(i).TabId) & "</TabId>"
                 strSerializer += "</iModule>"

@@ -360,9 +360,9 @@ Public Class Utils
     Public Shared Function RoundToUnit(ByVal d As Double, ByVal unit As Double, ByVal roundDown As Boolean) As Double
         'Returns the value rounded up or down to the given unit of measure.
         If roundDown Then
-            Return Math.Round(Math.Round(d / unit - 0.5, 0) * unit, 2)
+            Return Math.Round(Math.Floor(d / unit) * unit, 2)
         Else
-            Return Math.Round(Math.Round(d / unit + 0.5, 0) * unit, 2)
+            Return Math.Round(Math.Ceiling(d / unit) * unit, 2)
         End If
     End Function
 #End Region

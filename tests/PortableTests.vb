@@ -36,7 +36,16 @@ Public Class PortableTests
         Site.ResetModule(9100) : Site.ResetModule(9101)
         c.AddSettings(9100, "<Settings><Template>New</Template></Settings>")
         c.AddSettings(9101, "<Settings><Template>Old</Template></Settings>")
-        c.ImportModule(9101, c.ExportModule(9100), "01.00.00", 1)
+        c.AddSlide(New SlideInfo With {.ModuleId = 9100, .Title = "D", .Locale = "all", .StartDate = New Date(2020, 1, 2, 3, 4, 0), .Content = "", .Permissions = "", .Modules = "", .MediaPlayer = ""})
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture, exported As String
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("th-TH")
+        Try
+            exported = c.ExportModule(9100)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        c.ImportModule(9101, exported, "01.00.00", 1)
+        Assert.Equal(New Date(2020, 1, 2, 3, 4, 0), c.ListSlides(9101, "", 0, 10, False, True).Cast(Of SlideInfo).Single().StartDate)
         Assert.Equal("New", c.GetSettings(9101).Template)
         Assert.Equal("<Settings><Template>New</Template></Settings>", c.GetSettings(9101).Settings)
     End Sub

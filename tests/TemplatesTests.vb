@@ -97,6 +97,13 @@ Public Class TemplatesTests
         c.AddSettings(3, "<Settings><Template>" & T.ToUpper() & "</Template></Settings>")
         Dim page As String = S.Get(List)
         Assert.Matches("alert\('[^']*Page Two[^']*Slideshow on Page Two", Act(page, T, "btnDelete"))
+        Dim data As String = Path.Combine(Site.MapPath, "App_Data", "Portal.xml"), xml As String = File.ReadAllText(data)
+        File.WriteAllText(data, xml.Replace("title=""Slideshow on Page Two""", "title=""Bob's Slideshow"""))
+        Try
+            Assert.Contains("alert('This template is in use on page Page Two by module Bob\u0027s Slideshow and", Act(page, T, "btnDelete"))
+        Finally
+            File.WriteAllText(data, xml)
+        End Try
         Assert.True(Directory.Exists(Path.Combine(Root, T)))
         c.DeleteSettings(3)
         Assert.DoesNotContain(">" & T & "<", Act(page, T, "btnDelete"))
