@@ -16,16 +16,22 @@ Namespace UI.Controls
 
 #Region "Private Members"
 
+        ' Each handler is built from its template, so setting a script again replaces it.
+        Private Const OnAllCompleteTemplate As String = "function [FUNCTIONNAME](event, data) { [SCRIPT] }"
+        Private Const OnCompleteTemplate As String = "function [FUNCTIONNAME](event, queueID, fileObj, response) { [SCRIPT] }"
+        Private Const OnErrorTemplate As String = "function [FUNCTIONNAME](event, queueID, fileObj, errorObj) { [SCRIPT] }"
+        Private Const OnProgressTemplate As String = "function [FUNCTIONNAME](event, queueID, fileObj, data) { [SCRIPT]}"
+        Private Const OnSelectTemplate As String = "function [FUNCTIONNAME](event, queueID, fileObj) { [SCRIPT]}"
         Private _Auto As Boolean = True
         Private _ButtonText As String = "BROWSE"
         Private _FileDesc As String
         Private _FileExt As String
         Private _Folder As String
-        Private _OnAllComplete As String = "function [FUNCTIONNAME](event, data) { [SCRIPT] }"
-        Private _OnComplete As String = "function [FUNCTIONNAME](event, queueID, fileObj, response) { [SCRIPT] }"
-        Private _OnError As String = "function [FUNCTIONNAME](event, queueID, fileObj, errorObj) { [SCRIPT] }"
-        Private _OnProgress As String = "function [FUNCTIONNAME](event, queueID, fileObj, data) { [SCRIPT]}"
-        Private _OnSelect As String = "function [FUNCTIONNAME](event, queueID, fileObj) { [SCRIPT]}"
+        Private _OnAllComplete As String = OnAllCompleteTemplate
+        Private _OnComplete As String = OnCompleteTemplate
+        Private _OnError As String = OnErrorTemplate
+        Private _OnProgress As String = OnProgressTemplate
+        Private _OnSelect As String = OnSelectTemplate
         Private _ScriptData As Dictionary(Of String, String)
         Private _SizeLimit As String = "262000000"
 
@@ -98,7 +104,7 @@ Namespace UI.Controls
                 Return _OnAllComplete.Replace("[SCRIPT]", "")
             End Get
             Set(ByVal value As String)
-                _OnAllComplete = "function [FUNCTIONNAME](event, data) { " & value & " }"
+                _OnAllComplete = OnAllCompleteTemplate.Replace("[SCRIPT]", value)
             End Set
         End Property
 
@@ -107,7 +113,7 @@ Namespace UI.Controls
                 Return _OnComplete.Replace("[SCRIPT]", "")
             End Get
             Set(ByVal value As String)
-                _OnComplete = "function [FUNCTIONNAME](event, queueID, fileObj, response) { " & value & " }"
+                _OnComplete = OnCompleteTemplate.Replace("[SCRIPT]", value)
             End Set
         End Property
 
@@ -116,7 +122,7 @@ Namespace UI.Controls
                 Return _OnProgress.Replace("[SCRIPT]", "")
             End Get
             Set(ByVal value As String)
-                _OnProgress = "function [FUNCTIONNAME](event, queueID, fileObj, data) { " & value & "}"
+                _OnProgress = OnProgressTemplate.Replace("[SCRIPT]", value)
             End Set
         End Property
 
@@ -125,7 +131,7 @@ Namespace UI.Controls
                 Return _OnSelect.Replace("[SCRIPT]", "")
             End Get
             Set(ByVal value As String)
-                _OnSelect = "function [FUNCTIONNAME](event, queueID, fileObj) { " & value & "}"
+                _OnSelect = OnSelectTemplate.Replace("[SCRIPT]", value)
             End Set
         End Property
 
@@ -134,7 +140,7 @@ Namespace UI.Controls
                 Return _OnError.Replace("[SCRIPT]", "")
             End Get
             Set(ByVal value As String)
-                _OnError = "function [FUNCTIONNAME](event, queueID, fileObj, errorObj) { " & value & " }"
+                _OnError = OnErrorTemplate.Replace("[SCRIPT]", value)
             End Set
         End Property
 
