@@ -373,8 +373,8 @@ Partial Public Class Templates
                 Dim btnExport As ImageButton = CType(e.Item.FindControl("btnExport"), ImageButton)
                 Dim btnApply As ImageButton = CType(e.Item.FindControl("btnApply"), ImageButton)
 
-                ' The argument has the form "index|name", such as "3|Dark". Split at 452 keeps
-                ' only the text up to a second "|".
+                ' The argument has the form "index|name", such as "3|Dark". The Split in
+                ' dlTemplates_OnItemCommand keeps only the text up to a second "|".
                 Dim argument As String = e.Item.ItemIndex.ToString & "|" & DataBinder.Eval(e.Item.DataItem, "TemplateName")
 
                 If Not imgScreenShot Is Nothing Then

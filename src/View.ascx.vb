@@ -109,7 +109,7 @@ Public Class View
     ''' </summary>
     Private SearchIndex As Integer = -1
     ''' <summary>
-    ''' Compared at 810 with the cached stylesheet's write time.
+    ''' Compared in RegisterCSS with the cached stylesheet's write time.
     ''' </summary>
     Private LastWriteTime As DateTime
     Private SlideInfoList As New List(Of SlideInfo)
@@ -231,7 +231,7 @@ Public Class View
                 End If
                 Interval = "5000"
                 ' Interval, PreloadDuration and StartItem are written unquoted into the script
-                ' object at 677-681, so only numeric text replaces their defaults.
+                ' object in RegisterJavaScript, so only numeric text replaces their defaults.
                 If SettingsDoc.OuterXml.Contains("Interval") AndAlso
                      Not String.IsNullOrEmpty(SettingsDoc.SelectSingleNode("Interval").InnerText) AndAlso
                      IsNumeric(SettingsDoc.SelectSingleNode("Interval").InnerText) Then
@@ -267,7 +267,7 @@ Public Class View
                 If SettingsDoc.OuterXml.Contains("RandomShow") Then
                     RandomShow = CBool(SettingsDoc.SelectSingleNode("RandomShow").InnerText)
                 End If
-                ' NumberOfSlides is the count asked of ListSlides at 469; the default fetches
+                ' NumberOfSlides is the count asked of ListSlides below; the default fetches
                 ' up to 100.
                 NumberOfSlides = 100
                 If SettingsDoc.OuterXml.Contains("NumberOfSlides") AndAlso
@@ -740,8 +740,8 @@ Public Class View
                 End If
                 strMP &= ExcludeIndexNotIn & " };"
                 Page.ClientScript.RegisterStartupScript(Me.GetType(), "DotNetNuke-MediaPlayer-" & ModuleId.ToString, MP & strMP, True)
-                ' $slideNumber is the parameter name of the startCallback function built at
-                ' 682.
+                ' $slideNumber is the parameter name of the startCallback function built
+                ' below.
                 strStartCallback = "createPlayertrigger" & ModuleId.ToString & "($slideNumber);"
             End If
 
@@ -1026,7 +1026,7 @@ Public Class View
                         w.WriteStartElement("div")
                         w.WriteAttributeString("id", "tooltip-" & ModuleId.ToString & "-" & SlideInfoList(i).ItemId.ToString)
                         ' Tooltip text is decoded, then escaped again by the writer. Decoding
-                        ' the finished string at 897 turns any markup in a tooltip back into
+                        ' the finished string below turns any markup in a tooltip back into
                         ' live HTML inside the hidden div.
                         w.WriteString(Server.HtmlDecode(SlideInfoList(i).Tooltip))
                         w.WriteEndElement()
