@@ -229,29 +229,29 @@ Partial Public Class Configuration
                             ' not the position within the category.
                             RowLiteral.Text = String.Format("<tr class=""{0}""><td class=""HasTooltip"" title=""<img src='{1}' />"">", IIf(i Mod 2 = 0, "even", "odd"), imgurl)
                             Me.phTemplates.Controls.Add(RowLiteral)
-                            Dim templatelist As New RadioButton
+                            Dim rbTemplate As New RadioButton
                             ' The ID is the template folder name and is read back as the template
                             ' name in rblTemplates_SelectedIndexChanged. Folder names are unique
                             ' within Templates and each template has one category, so each ID is
                             ' added once.
-                            templatelist.ID = templates.Item(i).TemplateName
-                            templatelist.Text = templates.Item(i).TemplateName
+                            rbTemplate.ID = templates.Item(i).TemplateName
+                            rbTemplate.Text = templates.Item(i).TemplateName
                             ' All buttons share one group name, so only one template can be
                             ' checked across all categories.
-                            templatelist.GroupName = "rblTemplates"
+                            rbTemplate.GroupName = "rblTemplates"
                             ' Choosing a template posts back at once and loads that template's
                             ' defaults into the form. Nothing is stored until Update is clicked.
-                            templatelist.AutoPostBack = True
+                            rbTemplate.AutoPostBack = True
                             Dim CurrentTemplateName As String = lblTemplateName.Text
                             If templates.Item(i).TemplateName = CurrentTemplateName Then
-                                templatelist.Checked = True
+                                rbTemplate.Checked = True
                             End If
 
                             ' The handler is attached again on each request because the buttons
                             ' are new objects every time.
-                            AddHandler templatelist.CheckedChanged, AddressOf rblTemplates_SelectedIndexChanged
+                            AddHandler rbTemplate.CheckedChanged, AddressOf rblTemplates_SelectedIndexChanged
 
-                            Me.phTemplates.Controls.Add(templatelist)
+                            Me.phTemplates.Controls.Add(rbTemplate)
 
                             Dim EndRowLiteral As New Literal
                             EndRowLiteral.Text = "</td></tr>"

@@ -70,11 +70,11 @@ Partial Public Class ImagePicker
     ''' <summary>
     ''' listing all supported file in selected folder
     ''' </summary>
-    ''' <param name="p_sPhysicalImgageDir"></param>
+    ''' <param name="p_sPhysicalImageDir"></param>
     ''' <remarks></remarks>
-    Private Sub ShowImages(ByVal p_sPhysicalImgageDir As String)
+    Private Sub ShowImages(ByVal p_sPhysicalImageDir As String)
         Try
-            Dim objParentDirectory As New DirectoryInfo(p_sPhysicalImgageDir)
+            Dim objParentDirectory As New DirectoryInfo(p_sPhysicalImageDir)
             Dim objArrayList As New ArrayList  ' Empty ArrayList And assign it to datagrid
             ' Add Dir And Images to ArrayList
             If (FileType.ToLower = "media") Then
@@ -209,9 +209,9 @@ Partial Public Class ImagePicker
                     End If
                 End If
 
-                Dim strLabel As Label = CType(e.Item.FindControl("itemLabel"), Label)
-                If strLabel.Text.Length > 15 Then
-                    strLabel.Text = strLabel.Text.Substring(0, 10) & "~" & strLabel.Text.Substring(strLabel.Text.Length - 4, 4)
+                Dim lblItem As Label = CType(e.Item.FindControl("itemLabel"), Label)
+                If lblItem.Text.Length > 15 Then
+                    lblItem.Text = lblItem.Text.Substring(0, 10) & "~" & lblItem.Text.Substring(lblItem.Text.Length - 4, 4)
                 End If
             End If
         Catch ex As Exception

@@ -338,51 +338,51 @@ Public Class SlideController
 
         ' Every <Slide> becomes a new row under the target ModuleID; the exported module's IDs
         ' are not used.
-        For Each xmlSlides As XmlNode In xmlDoc.SelectNodes("/Content/Slides/Slide")
+        For Each xmlSlide As XmlNode In xmlDoc.SelectNodes("/Content/Slides/Slide")
             objSlideInfo = New SlideInfo
             objSlideInfo.ModuleId = ModuleID
             ' A field is assigned only when its name occurs somewhere in this slide's markup.
             ' Otherwise the SlideInfo default stays, such as IsEnabled True, Locale "all" and
             ' BreakLine "<hr />".
-            If xmlSlides.OuterXml.Contains("IsEnabled") Then objSlideInfo.IsEnabled = CBool(xmlSlides.Item("IsEnabled").InnerText)
-            If xmlSlides.OuterXml.Contains("Locale") Then objSlideInfo.Locale = xmlSlides.Item("Locale").InnerText
-            If xmlSlides.OuterXml.Contains("Mode") Then objSlideInfo.Mode = CInt(xmlSlides.Item("Mode").InnerText)
-            If xmlSlides.OuterXml.Contains("ImagePath") Then objSlideInfo.ImagePath = xmlSlides.Item("ImagePath").InnerText
-            If xmlSlides.OuterXml.Contains("ImageAlt") Then objSlideInfo.ImageAlt = xmlSlides.Item("ImageAlt").InnerText
-            If xmlSlides.OuterXml.Contains("ThumbnailPath") Then objSlideInfo.ThumbnailPath = xmlSlides.Item("ThumbnailPath").InnerText
-            If xmlSlides.OuterXml.Contains("ThumbnailAlt") Then objSlideInfo.ThumbnailAlt = xmlSlides.Item("ThumbnailAlt").InnerText
-            If xmlSlides.OuterXml.Contains("Link") Then objSlideInfo.Link = xmlSlides.Item("Link").InnerText
+            If xmlSlide.OuterXml.Contains("IsEnabled") Then objSlideInfo.IsEnabled = CBool(xmlSlide.Item("IsEnabled").InnerText)
+            If xmlSlide.OuterXml.Contains("Locale") Then objSlideInfo.Locale = xmlSlide.Item("Locale").InnerText
+            If xmlSlide.OuterXml.Contains("Mode") Then objSlideInfo.Mode = CInt(xmlSlide.Item("Mode").InnerText)
+            If xmlSlide.OuterXml.Contains("ImagePath") Then objSlideInfo.ImagePath = xmlSlide.Item("ImagePath").InnerText
+            If xmlSlide.OuterXml.Contains("ImageAlt") Then objSlideInfo.ImageAlt = xmlSlide.Item("ImageAlt").InnerText
+            If xmlSlide.OuterXml.Contains("ThumbnailPath") Then objSlideInfo.ThumbnailPath = xmlSlide.Item("ThumbnailPath").InnerText
+            If xmlSlide.OuterXml.Contains("ThumbnailAlt") Then objSlideInfo.ThumbnailAlt = xmlSlide.Item("ThumbnailAlt").InnerText
+            If xmlSlide.OuterXml.Contains("Link") Then objSlideInfo.Link = xmlSlide.Item("Link").InnerText
             ' CBool accepts the "True"/"False" text that ExportModule writes with
             ' Boolean.ToString.
-            If xmlSlides.OuterXml.Contains("Target") Then objSlideInfo.Target = CBool(xmlSlides.Item("Target").InnerText)
-            If xmlSlides.OuterXml.Contains("ShowIntrotext") Then objSlideInfo.ShowIntrotext = CBool(xmlSlides.Item("ShowIntrotext").InnerText)
-            If xmlSlides.OuterXml.Contains("Title") Then objSlideInfo.Title = xmlSlides.Item("Title").InnerText
-            If xmlSlides.OuterXml.Contains("SubTitle") Then objSlideInfo.SubTitle = xmlSlides.Item("SubTitle").InnerText
-            If xmlSlides.OuterXml.Contains("Description") Then objSlideInfo.Description = xmlSlides.Item("Description").InnerText
-            If xmlSlides.OuterXml.Contains("ShowContent") Then objSlideInfo.ShowContent = CBool(xmlSlides.Item("ShowContent").InnerText)
-            If xmlSlides.OuterXml.Contains("Content") Then objSlideInfo.Content = xmlSlides.Item("Content").InnerText
-            If xmlSlides.OuterXml.Contains("ShowTooltip") Then objSlideInfo.ShowTooltip = CBool(xmlSlides.Item("ShowTooltip").InnerText)
-            If xmlSlides.OuterXml.Contains("Tooltip") Then objSlideInfo.Tooltip = xmlSlides.Item("Tooltip").InnerText
-            If xmlSlides.OuterXml.Contains("Permissions") Then objSlideInfo.Permissions = xmlSlides.Item("Permissions").InnerText
-            If xmlSlides.OuterXml.Contains("Modules") Then objSlideInfo.Modules = xmlSlides.Item("Modules").InnerText
-            If xmlSlides.OuterXml.Contains("MediaPlayer") Then objSlideInfo.MediaPlayer = xmlSlides.Item("MediaPlayer").InnerText
-            If xmlSlides.OuterXml.Contains("WrapModules") Then objSlideInfo.WrapModules = CBool(xmlSlides.Item("WrapModules").InnerText)
-            If xmlSlides.OuterXml.Contains("StartDate") Then
+            If xmlSlide.OuterXml.Contains("Target") Then objSlideInfo.Target = CBool(xmlSlide.Item("Target").InnerText)
+            If xmlSlide.OuterXml.Contains("ShowIntrotext") Then objSlideInfo.ShowIntrotext = CBool(xmlSlide.Item("ShowIntrotext").InnerText)
+            If xmlSlide.OuterXml.Contains("Title") Then objSlideInfo.Title = xmlSlide.Item("Title").InnerText
+            If xmlSlide.OuterXml.Contains("SubTitle") Then objSlideInfo.SubTitle = xmlSlide.Item("SubTitle").InnerText
+            If xmlSlide.OuterXml.Contains("Description") Then objSlideInfo.Description = xmlSlide.Item("Description").InnerText
+            If xmlSlide.OuterXml.Contains("ShowContent") Then objSlideInfo.ShowContent = CBool(xmlSlide.Item("ShowContent").InnerText)
+            If xmlSlide.OuterXml.Contains("Content") Then objSlideInfo.Content = xmlSlide.Item("Content").InnerText
+            If xmlSlide.OuterXml.Contains("ShowTooltip") Then objSlideInfo.ShowTooltip = CBool(xmlSlide.Item("ShowTooltip").InnerText)
+            If xmlSlide.OuterXml.Contains("Tooltip") Then objSlideInfo.Tooltip = xmlSlide.Item("Tooltip").InnerText
+            If xmlSlide.OuterXml.Contains("Permissions") Then objSlideInfo.Permissions = xmlSlide.Item("Permissions").InnerText
+            If xmlSlide.OuterXml.Contains("Modules") Then objSlideInfo.Modules = xmlSlide.Item("Modules").InnerText
+            If xmlSlide.OuterXml.Contains("MediaPlayer") Then objSlideInfo.MediaPlayer = xmlSlide.Item("MediaPlayer").InnerText
+            If xmlSlide.OuterXml.Contains("WrapModules") Then objSlideInfo.WrapModules = CBool(xmlSlide.Item("WrapModules").InnerText)
+            If xmlSlide.OuterXml.Contains("StartDate") Then
                 ' A new DateTimeFormatInfo is culture-independent, so month-first text is read
                 ' the same way whatever the server culture.
                 Dim dtfInfo As New DateTimeFormatInfo()
                 dtfInfo.FullDateTimePattern = "MM/dd/yyyy HH:mm"
-                objSlideInfo.StartDate = DateTime.Parse(xmlSlides.Item("StartDate").InnerText, dtfInfo)
+                objSlideInfo.StartDate = DateTime.Parse(xmlSlide.Item("StartDate").InnerText, dtfInfo)
             End If
-            If xmlSlides.OuterXml.Contains("EndDate") Then
+            If xmlSlide.OuterXml.Contains("EndDate") Then
                 Dim dtfInfo As New DateTimeFormatInfo()
                 dtfInfo.FullDateTimePattern = "MM/dd/yyyy HH:mm"
-                objSlideInfo.EndDate = DateTime.Parse(xmlSlides.Item("EndDate").InnerText, dtfInfo)
+                objSlideInfo.EndDate = DateTime.Parse(xmlSlide.Item("EndDate").InnerText, dtfInfo)
             End If
-            If xmlSlides.OuterXml.Contains("BreakLine") Then objSlideInfo.BreakLine = HtmlDecode(xmlSlides.Item("BreakLine").InnerText)
-            If xmlSlides.OuterXml.Contains("IsSearchable") Then objSlideInfo.IsSearchable = CBool(xmlSlides.Item("IsSearchable").InnerText)
-            If xmlSlides.OuterXml.Contains("SearchSummary") Then objSlideInfo.SearchSummary = xmlSlides.Item("SearchSummary").InnerText
-            If xmlSlides.OuterXml.Contains("SortOrder") Then objSlideInfo.SortOrder = CInt(xmlSlides.Item("SortOrder").InnerText)
+            If xmlSlide.OuterXml.Contains("BreakLine") Then objSlideInfo.BreakLine = HtmlDecode(xmlSlide.Item("BreakLine").InnerText)
+            If xmlSlide.OuterXml.Contains("IsSearchable") Then objSlideInfo.IsSearchable = CBool(xmlSlide.Item("IsSearchable").InnerText)
+            If xmlSlide.OuterXml.Contains("SearchSummary") Then objSlideInfo.SearchSummary = xmlSlide.Item("SearchSummary").InnerText
+            If xmlSlide.OuterXml.Contains("SortOrder") Then objSlideInfo.SortOrder = CInt(xmlSlide.Item("SortOrder").InnerText)
 
             ' The new slide's ID is not needed here.
             AddSlide(objSlideInfo)

@@ -425,15 +425,15 @@ Partial Class TemplateEditor
         Dim objSubs As String()
         Dim objSub As String
         Dim objFile As FileInfo
-        Dim objFiles2 As FileInfo()
+        Dim objFiles As FileInfo()
         Dim objRow As DataRow
         Dim FileName As String
         Dim size As String
         objDirInfo = New DirectoryInfo(Path)
-        objFiles2 = objDirInfo.GetFiles()
+        objFiles = objDirInfo.GetFiles()
         objSubs = Directory.GetDirectories(Path)
-        If objFiles2.Length <> 0 OrElse objSubs.Length <> 0 Then
-            For Each objFile In objFiles2
+        If objFiles.Length <> 0 OrElse objSubs.Length <> 0 Then
+            For Each objFile In objFiles
                 objRow = table.NewRow
                 FileName = objFile.FullName.Replace(IO.Path.GetFullPath(GetTemplatePhysicalPath(TemplateName)), "")
                 FileName = FileName.Remove(0, 1)
@@ -776,14 +776,14 @@ Partial Class TemplateEditor
         End Try
     End Sub
 
-    Protected Sub cmdUploadFile_Click1(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdUploadFile.Click
+    Protected Sub cmdUploadFile_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdUploadFile.Click
         Dim objUploadFile As HttpPostedFile
-        Dim file As String
+        Dim strExtension As String
         For i As Integer = 0 To Request.Files.Count - 1
             If Request.Files(i).FileName.Trim.Length > 0 Then
                 objUploadFile = Request.Files(i)
-                file = Path.GetExtension(objUploadFile.FileName).ToLower
-                If ((Not objUploadFile Is Nothing) AndAlso (objUploadFile.FileName.Length > 0) AndAlso ((file = ".jpg") Or (file = ".jpeg") Or (file = ".png") Or (file = ".gif") Or (file = ".zip") Or (file = ".css") Or (file = ".xml") Or (file = ".htm") Or (file = ".html") Or (file = ".js"))) Then
+                strExtension = Path.GetExtension(objUploadFile.FileName).ToLower
+                If ((Not objUploadFile Is Nothing) AndAlso (objUploadFile.FileName.Length > 0) AndAlso ((strExtension = ".jpg") Or (strExtension = ".jpeg") Or (strExtension = ".png") Or (strExtension = ".gif") Or (strExtension = ".zip") Or (strExtension = ".css") Or (strExtension = ".xml") Or (strExtension = ".htm") Or (strExtension = ".html") Or (strExtension = ".js"))) Then
                     objUploadFile.SaveAs(Path.Combine(Me.GetTemplatePhysicalPath(TemplateName), Path.GetFileName(objUploadFile.FileName)))
                 End If
             End If

@@ -157,10 +157,10 @@ Public Class Utils
                         If Not Path.GetFullPath(fileName).StartsWith(basePath, StringComparison.OrdinalIgnoreCase) Then
                             Continue While
                         End If
-                        Dim directoryName1 As String = Path.GetDirectoryName(fileName)
+                        Dim entryDirectoryName As String = Path.GetDirectoryName(fileName)
 
-                        If Not Directory.Exists(directoryName1) Then
-                            Directory.CreateDirectory(directoryName1)
+                        If Not Directory.Exists(entryDirectoryName) Then
+                            Directory.CreateDirectory(entryDirectoryName)
                         End If
 
                         Using streamWriter As FileStream = File.Create(fileName)

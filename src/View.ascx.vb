@@ -906,30 +906,30 @@ Public Class View
 
                 ' Substring(1) drops the leading "&" of the first pair.
                 Dim TooltipCSSHref As String = ResolveUrl("Handlers/Style.ashx?" & TooltipCSSQuery.Substring(1))
-                Dim objLink1 As New HtmlLink
-                objLink1.Href = TooltipCSSHref
-                objLink1.Attributes("rel") = "stylesheet"
-                objLink1.Attributes("type") = "text/css"
-                Page.Header.Controls.Add(objLink1)
+                Dim objTooltipLink As New HtmlLink
+                objTooltipLink.Href = TooltipCSSHref
+                objTooltipLink.Attributes("rel") = "stylesheet"
+                objTooltipLink.Attributes("type") = "text/css"
+                Page.Header.Controls.Add(objTooltipLink)
             End If
             ' The tooltip link is added before this point, so the early Exit Sub on a valid
             ' cache does not drop it.
-            Dim file1 As String = ResolveUrl("Templates/" & Template & "/style.css")
-            Dim Path1 As String = file1.Substring(0, file1.IndexOf("/style.css"))
+            Dim strCSSFile As String = ResolveUrl("Templates/" & Template & "/style.css")
+            Dim strCSSPath As String = strCSSFile.Substring(0, strCSSFile.IndexOf("/style.css"))
             ' The RTL stylesheet is used only when RightToLeft is on and the template ships
             ' style.RTL.css; otherwise style.css stays.
             If RightToLeft AndAlso IO.File.Exists(Server.MapPath(ResolveUrl("Templates/" & Template & "/style.RTL.css"))) Then
-                file1 = ResolveUrl("Templates/" & Template & "/style.RTL.css")
-                Path1 = file1.Substring(0, file1.IndexOf("/style.RTL.css"))
+                strCSSFile = ResolveUrl("Templates/" & Template & "/style.RTL.css")
+                strCSSPath = strCSSFile.Substring(0, strCSSFile.IndexOf("/style.RTL.css"))
             End If
             ' The cached copy lives under the portal home folder at
             ' DreamSlider\<ModuleId>\Cache\ and has the same file name as the chosen template
             ' stylesheet, plain or RTL.
-            Dim strPath As String = PortalController.GetCurrentPortalSettings().HomeDirectoryMapPath & "DreamSlider\" & CStr(ModuleId) & "\Cache\" & IO.Path.GetFileName(file1)
+            Dim strPath As String = PortalController.GetCurrentPortalSettings().HomeDirectoryMapPath & "DreamSlider\" & CStr(ModuleId) & "\Cache\" & IO.Path.GetFileName(strCSSFile)
             If IO.File.Exists(strPath) Then
                 Dim fInfoCache As New FileInfo(strPath)
                 Dim CacheCreated As DateTime = fInfoCache.LastWriteTime
-                Dim fInfoMain As New FileInfo(Me.Context.Server.MapPath(file1))
+                Dim fInfoMain As New FileInfo(Me.Context.Server.MapPath(strCSSFile))
                 Dim CSSLastWrite As DateTime = fInfoMain.LastWriteTime
                 Dim SettingLastWrite As DateTime = Me.LastWriteTime
                 ' The cached stylesheet is used only when it is newer than both the stored
@@ -937,7 +937,7 @@ Public Class View
                 ' Style.ashx link below.
                 If SettingLastWrite < CacheCreated AndAlso CSSLastWrite < CacheCreated Then
                     Dim objLink As New HtmlLink
-                    objLink.Href = PortalController.GetCurrentPortalSettings().HomeDirectory & "DreamSlider/" & CStr(ModuleId) & "/Cache/" & IO.Path.GetFileName(file1)
+                    objLink.Href = PortalController.GetCurrentPortalSettings().HomeDirectory & "DreamSlider/" & CStr(ModuleId) & "/Cache/" & IO.Path.GetFileName(strCSSFile)
                     objLink.Attributes("rel") = "stylesheet"
                     objLink.Attributes("type") = "text/css"
                     Page.Header.Controls.Add(objLink)
@@ -947,8 +947,8 @@ Public Class View
 
             Dim strCSSQuery As String = ""
             Dim TemplateCSSParameters As New Dictionary(Of String, String)
-            TemplateCSSParameters.Add("File", file1)
-            TemplateCSSParameters.Add("Path", Path1)
+            TemplateCSSParameters.Add("File", strCSSFile)
+            TemplateCSSParameters.Add("Path", strCSSPath)
             TemplateCSSParameters.Add("PortalID", PortalId.ToString)
             TemplateCSSParameters.Add("ModuleID", ModuleId.ToString)
             TemplateCSSParameters.Add("Width", Width)
@@ -1016,31 +1016,31 @@ Public Class View
             ' whose IDs match the selectors in the tooltip script.
             If HasTip Then
                 Dim sb As New System.Text.StringBuilder
-                Dim w As XmlTextWriter = New XmlTextWriter(New StringWriterWithEncoding(sb, System.Text.Encoding.UTF8))
-                w.Formatting = System.Xml.Formatting.Indented
-                w.WriteStartElement("div")
-                w.WriteAttributeString("id", "tooltip-" & ModuleId.ToString)
-                w.WriteAttributeString("style", "display:none;")
+                Dim objWriter As XmlTextWriter = New XmlTextWriter(New StringWriterWithEncoding(sb, System.Text.Encoding.UTF8))
+                objWriter.Formatting = System.Xml.Formatting.Indented
+                objWriter.WriteStartElement("div")
+                objWriter.WriteAttributeString("id", "tooltip-" & ModuleId.ToString)
+                objWriter.WriteAttributeString("style", "display:none;")
                 For i As Integer = 0 To SlideInfoList.Count - 1
                     If SlideInfoList(i).ShowTooltip = True AndAlso Me.ShowTooltip = True Then
-                        w.WriteStartElement("div")
-                        w.WriteAttributeString("id", "tooltip-" & ModuleId.ToString & "-" & SlideInfoList(i).ItemId.ToString)
+                        objWriter.WriteStartElement("div")
+                        objWriter.WriteAttributeString("id", "tooltip-" & ModuleId.ToString & "-" & SlideInfoList(i).ItemId.ToString)
                         ' Tooltip text is decoded, then escaped again by the writer. Decoding
                         ' the finished string below turns any markup in a tooltip back into
                         ' live HTML inside the hidden div.
-                        w.WriteString(Server.HtmlDecode(SlideInfoList(i).Tooltip))
-                        w.WriteEndElement()
+                        objWriter.WriteString(Server.HtmlDecode(SlideInfoList(i).Tooltip))
+                        objWriter.WriteEndElement()
                     End If
                 Next
-                w.WriteEndElement()
+                objWriter.WriteEndElement()
                 Dim objLiteral As New Literal
                 objLiteral.Text = Server.HtmlDecode(sb.ToString)
                 Controls.Add(objLiteral)
             End If
 
-            Dim objLiteral1 As New Literal
-            objLiteral1.Text = Server.HtmlDecode("<div style=""display:none;""><a href=""http://www.vendor.example"" >Free DNN Modules</a><a href=""http://www.product.example"">jquery dnn slider dotnetnuke</a></div>" & vbCrLf)
-            Controls.Add(objLiteral1)
+            Dim objLinksLiteral As New Literal
+            objLinksLiteral.Text = Server.HtmlDecode("<div style=""display:none;""><a href=""http://www.vendor.example"" >Free DNN Modules</a><a href=""http://www.product.example"">jquery dnn slider dotnetnuke</a></div>" & vbCrLf)
+            Controls.Add(objLinksLiteral)
         Catch x As Exception
             ProcessModuleLoadException(Me, x)
         End Try
@@ -1051,27 +1051,27 @@ Public Class View
     ''' NoContainerNoMenu and modules from this tab get NoContainer.
     ''' </summary>
     Private Function GetModuleInfo(ByVal modId As Integer, ByVal _tabId As Integer) As ModuleInfo
-        Dim mod1 As ModuleInfo
+        Dim objModule As ModuleInfo
         Try
-            mod1 = (New ModuleController).GetModule(modId, _tabId).Clone()
+            objModule = (New ModuleController).GetModule(modId, _tabId).Clone()
         Catch
-            mod1 = Nothing
-            Return mod1
+            objModule = Nothing
+            Return objModule
         End Try
         ' Null start and end dates are made open-ended.
-        If Null.IsNull(mod1.StartDate) Then mod1.StartDate = DateTime.MinValue
-        If Null.IsNull(mod1.EndDate) Then mod1.EndDate = DateTime.MaxValue
-        If mod1.TabID <> Me.TabId Then
-            mod1.ContainerSrc = ResolveUrl("Resources/Containers/NoContainerNoMenu.ascx")
-        ElseIf mod1.TabID = Me.TabId Then
-            mod1.ContainerSrc = ResolveUrl("Resources/Containers/NoContainer.ascx")
+        If Null.IsNull(objModule.StartDate) Then objModule.StartDate = DateTime.MinValue
+        If Null.IsNull(objModule.EndDate) Then objModule.EndDate = DateTime.MaxValue
+        If objModule.TabID <> Me.TabId Then
+            objModule.ContainerSrc = ResolveUrl("Resources/Containers/NoContainerNoMenu.ascx")
+        ElseIf objModule.TabID = Me.TabId Then
+            objModule.ContainerSrc = ResolveUrl("Resources/Containers/NoContainer.ascx")
         End If
-        If mod1.ContainerSrc = "" Then
-            mod1.ContainerSrc = Me.PortalSettings.ActiveTab.ContainerSrc
+        If objModule.ContainerSrc = "" Then
+            objModule.ContainerSrc = Me.PortalSettings.ActiveTab.ContainerSrc
         End If
-        mod1.ContainerSrc = DotNetNuke.UI.Skins.SkinController.FormatSkinSrc(mod1.ContainerSrc, Me.PortalSettings)
-        mod1.ContainerPath = DotNetNuke.UI.Skins.SkinController.FormatSkinPath(mod1.ContainerSrc)
-        Return mod1
+        objModule.ContainerSrc = DotNetNuke.UI.Skins.SkinController.FormatSkinSrc(objModule.ContainerSrc, Me.PortalSettings)
+        objModule.ContainerPath = DotNetNuke.UI.Skins.SkinController.FormatSkinPath(objModule.ContainerSrc)
+        Return objModule
     End Function
 
     ''' <summary>
@@ -1090,21 +1090,21 @@ Public Class View
                 If SlideInfo.Mode = 1 Then
                     For Each iMod As iModule In SlideInfo.iModules
                         Dim paneToInjectInto As DotNetNuke.UI.Skins.Pane = Nothing
-                        Dim mod1 As ModuleInfo = GetModuleInfo(iMod.ModuleId, iMod.TabId)
-                        If Not mod1 Is Nothing Then
-                            If mod1.ModuleControl.SupportsPartialRendering Then
+                        Dim objModule As ModuleInfo = GetModuleInfo(iMod.ModuleId, iMod.TabId)
+                        If Not objModule Is Nothing Then
+                            If objModule.ModuleControl.SupportsPartialRendering Then
                                 Dim ctlPane As Control = FindControl("DreamSlideriMod" & iMod.ModuleId.ToString)
                                 If Not ctlPane Is Nothing Then
                                     paneToInjectInto = New DotNetNuke.UI.Skins.Pane(CType(ctlPane, HtmlContainerControl))
                                 End If
-                            ElseIf mod1.ModuleControl.SupportsPartialRendering = False Then
+                            ElseIf objModule.ModuleControl.SupportsPartialRendering = False Then
                                 Dim ctlPane As Control = FindControl("DreamSlideriMod" & iMod.ModuleId.ToString)
                                 If Not ctlPane Is Nothing Then
                                     paneToInjectInto = New DotNetNuke.UI.Skins.Pane(CType(ctlPane, HtmlContainerControl))
                                 End If
                             End If
                             If Not paneToInjectInto Is Nothing Then
-                                paneToInjectInto.InjectModule(mod1)
+                                paneToInjectInto.InjectModule(objModule)
                             End If
                         End If
                     Next
