@@ -9,5 +9,5 @@ Interface IImageStore
 	' true. If the ID is not present, the data store undergoes no observable state
 	' change, the response is not touched and the function returns false. In both
 	' cases, the amount of time taken to carry out this operation is roughly the same.
-	Function TryTransmitIfContains(ByVal id As String, ByVal response As System.Web.HttpResponseBase, ByVal TheCachePath As String) As Boolean
+	Function TryTransmitIfContains(ByVal id As String, ByVal response As System.Web.HttpResponseBase, ByVal cachePath As String) As Boolean
 End Interface

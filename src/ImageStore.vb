@@ -25,8 +25,8 @@ Class ImageStore
     ''' Writes the stored copy to the response when the cache folder holds one, and returns
     ''' whether it did.
     ''' </summary>
-    Public Function TryTransmitIfContains(ByVal strId As String, ByVal objResponse As HttpResponseBase, ByVal TheCachePath As String) As Boolean Implements IImageStore.TryTransmitIfContains
-        Dim strFileName As String = Path.Combine(TheCachePath, strId)
+    Public Function TryTransmitIfContains(ByVal strId As String, ByVal objResponse As HttpResponseBase, ByVal strCacheFolder As String) As Boolean Implements IImageStore.TryTransmitIfContains
+        Dim strFileName As String = Path.Combine(strCacheFolder, strId)
         If Not File.Exists(strFileName) Then Return False
         objResponse.BinaryWrite(File.ReadAllBytes(strFileName))
         Return True

@@ -14,19 +14,19 @@ Namespace DotNetNuke.UI.Skins
 
     ''' <summary>A pane: InjectModule loads the module's container, then its control into the container's ContentPane.</summary>
     Public Class Pane
-        Private ReadOnly _container As HtmlContainerControl
+        Private ReadOnly _pane As HtmlContainerControl
 
         Public Sub New(ByVal pane As HtmlContainerControl)
-            _container = pane
+            _pane = pane
         End Sub
 
         Public Sub InjectModule(ByVal objModule As ModuleInfo)
-            Dim page As Page = _container.Page
-            Dim host As Control = _container
+            Dim page As Page = _pane.Page
+            Dim host As Control = _pane
             If objModule.ContainerSrc <> "" Then
                 Dim container As Control = page.LoadControl(objModule.ContainerSrc)
                 container.ID = "ctr" & objModule.ModuleID
-                _container.Controls.Add(container)
+                _pane.Controls.Add(container)
                 host = If(container.FindControl("ContentPane"), container)
             End If
             Dim ctl As PortalModuleBase = CType(page.LoadControl(objModule.ModuleControl.ControlSrc), PortalModuleBase)
