@@ -201,8 +201,6 @@ Partial Public Class Configuration
                 templates.Add(template)
             Next
 
-            Dim CurrentCatgoryName As String = ""
-
             For Each Cat In Categories
 
                 Dim categoryline As New Literal
@@ -1029,7 +1027,7 @@ Partial Public Class Configuration
                 ' rb.ID is the template folder name set in BindTemplates. BindFromXML then
                 ' overwrites the template-driven fields with that template's defaults, while
                 ' fields not covered by its Properties.xml keep the values on the form.
-                lblTemplateName.Text = rb.ID.ToString
+                lblTemplateName.Text = rb.ID
                 BindFromXML()
             End If
 

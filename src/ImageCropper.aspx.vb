@@ -102,8 +102,7 @@ Public Class ImageCropper
                 ' The image is read from the start of the stream that was just written.
                 stream.Position = 0
                 Using CroppedImage As System.Drawing.Image = System.Drawing.Image.FromStream(stream, True)
-                    Dim CropPath As String = ImagePath
-                    CroppedImage.Save(CropPath, CroppedImage.RawFormat)
+                    CroppedImage.Save(ImagePath, CroppedImage.RawFormat)
                 End Using
             End Using
 

@@ -115,7 +115,7 @@ Partial Public Class ImagePicker
                 Dim RelativePath As String = objFileInfo.FullName.Replace(strPhysicalImageDir, "").Replace("\", "/")
                 objImageObject.Name = objFileInfo.Name
                 objImageObject.RelativePath = RelativePath
-                objImageObject.FileSize = "(" & Convert.ToString(Math.Round(Convert.ToDecimal(CLng(objFileInfo.Length / 1024)), 0)) & "kb)"
+                objImageObject.FileSize = "(" & CStr(CLng(objFileInfo.Length / 1024)) & "kb)"
                 objArrayList.Add(objImageObject)
             Next
         Catch ex As Exception

@@ -101,7 +101,6 @@ Public Class SlideController
     ''' that tab matches.
     ''' </summary>
     Private Function GetModuleInfo(ByVal PortalID As Integer, ByVal InnerModuleId As Integer, ByVal InnerTabId As Integer) As ModuleInfo
-        Dim modules As New ArrayList()
         Dim mCtrl As New ModuleController
 
         For Each m As ModuleInfo In mCtrl.GetTabModules(InnerTabId).Values

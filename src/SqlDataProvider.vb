@@ -32,7 +32,7 @@ Public Class SqlDataProvider
 
 #End Region
 
-#Region " Costructors "
+#Region " Constructors "
 
     Public Sub New()
 

@@ -15,8 +15,6 @@ Partial Class TemplateEditor
     Inherits Entities.Modules.PortalModuleBase
 
     Private TemplateName As String
-    Private Flag As Boolean = False
-    Private ReturnData As String
 
     Private Sub RegisterJavaScript()
         Try
@@ -282,7 +280,7 @@ Partial Class TemplateEditor
             Dim objCopiedItems As Hashtable
             Dim objDictionary As DictionaryEntry
             Dim fCut As Boolean
-            If (Not (Session("copiedFiles") Is Nothing)) AndAlso (Not (Session("copied") Is Nothing)) Then
+            If Not Session("copiedFiles") Is Nothing AndAlso Not Session("copied") Is Nothing Then
                 objCopiedItems = CType(Session("copiedFiles"), Hashtable)
                 fCut = CBool(Session("copied"))
                 For Each objDictionary In objCopiedItems
@@ -360,7 +358,7 @@ Partial Class TemplateEditor
 
     Private Function TranslatePhysicalPath(ByVal sPhysicalPath As String) As String
         Dim strVirtualRoot As String = HttpContext.Current.Request.PhysicalApplicationPath.TrimEnd(New Char() {"\"c, "/"c})
-        Dim strLinkUrl As String = sPhysicalPath.Replace(strVirtualRoot, String.Empty).Replace(Convert.ToChar(92), Convert.ToChar(47))
+        Dim strLinkUrl As String = sPhysicalPath.Replace(strVirtualRoot, String.Empty).Replace("\"c, "/"c)
         If Not (Me.Page.Request.ApplicationPath = "/") Then
             Return Me.Page.Request.ApplicationPath + strLinkUrl
         End If
@@ -448,7 +446,7 @@ Partial Class TemplateEditor
                 End If
                 SpaceUsed = CInt(SpaceUsed + CInt(objFile.Length) / 1024)
                 objRow("type") = "1"
-                objRow("Date") = DateTime.Parse(objFile.LastWriteTime.ToString).ToString("MM/dd/yyyy")
+                objRow("Date") = objFile.LastWriteTime.ToString("MM/dd/yyyy")
                 table.Rows.Add(objRow)
             Next
             For Each objSub In objSubs
@@ -559,8 +557,8 @@ Partial Class TemplateEditor
         End If
         Dim strExtension As String = System.IO.Path.GetExtension(strCurrentName).ToLower
         Dim sMappedFileType As String = Me.MapFileTypeToSyntax(strExtension)
-        Dim strCurrentState As String = CStr(IIf((Not (sMappedFileType = String.Empty)), "editable", "noteditable"))
-        If ((strExtension <> "") AndAlso ((((strExtension = ".png") OrElse (strExtension = ".jpg")) OrElse (strExtension = ".jpeg")) OrElse (strExtension = ".gif") OrElse (strExtension = ".tif") OrElse (strExtension = ".bmp"))) Then
+        Dim strCurrentState As String = CStr(IIf(sMappedFileType <> String.Empty, "editable", "noteditable"))
+        If strExtension <> "" AndAlso (strExtension = ".png" OrElse strExtension = ".jpg" OrElse strExtension = ".jpeg" OrElse strExtension = ".gif" OrElse strExtension = ".tif" OrElse strExtension = ".bmp") Then
             strCurrentState = "image"
         End If
         If ((e.CommandName = "Select") OrElse fEditFile) Then
@@ -589,65 +587,65 @@ Partial Class TemplateEditor
     End Sub
 
     Protected Sub gridFileManager_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridFileManager.ItemDataBound
-        If ((((e.Item.ItemType = ListItemType.Item) OrElse (e.Item.ItemType = ListItemType.AlternatingItem)) OrElse (e.Item.ItemType = ListItemType.EditItem)) OrElse (e.Item.ItemType = ListItemType.SelectedItem)) Then
+        If e.Item.ItemType = ListItemType.Item OrElse e.Item.ItemType = ListItemType.AlternatingItem OrElse e.Item.ItemType = ListItemType.EditItem OrElse e.Item.ItemType = ListItemType.SelectedItem Then
             Dim strFileName As String = DataBinder.Eval(e.Item.DataItem, "filename", "{0}").Trim.ToLower
             Dim strCurrentState As String = String.Empty
             Dim strExtension As String = System.IO.Path.GetExtension(strFileName)
             strCurrentState = ""
             Dim strPhysicalPath As String = Path.Combine(Me.GetTemplatePhysicalPath(TemplateName), strFileName)
-            If ((strExtension <> "") AndAlso ((((strExtension = ".png") OrElse (strExtension = ".jpg")) OrElse (strExtension = ".jpeg")) OrElse (strExtension = ".gif") OrElse (strExtension = ".tif") OrElse (strExtension = ".bmp"))) Then
+            If strExtension <> "" AndAlso (strExtension = ".png" OrElse strExtension = ".jpg" OrElse strExtension = ".jpeg" OrElse strExtension = ".gif" OrElse strExtension = ".tif" OrElse strExtension = ".bmp") Then
                 strCurrentState = "image"
             End If
             Dim imgFileName As Image = TryCast(e.Item.FindControl("imgFileName"), Image)
-            If (Not (imgFileName) Is Nothing) AndAlso strExtension <> "" Then
+            If Not imgFileName Is Nothing AndAlso strExtension <> "" Then
                 imgFileName.ImageUrl = Me.GetResPath("extension/" & strExtension.Remove(0, 1) + ".png")
             End If
             Dim lblFileName As Label = TryCast(e.Item.FindControl("lblFileName"), Label)
-            If (Not (lblFileName) Is Nothing) Then
+            If Not lblFileName Is Nothing Then
                 lblFileName.Text = DataBinder.Eval(e.Item.DataItem, "filename").ToString
                 If (strCurrentState = "image") Then
                     lblFileName.Attributes.Add("Title", ("<img src='" + (Me.TranslatePhysicalPath(strPhysicalPath) + "' />")))
                 End If
             End If
             Dim rename As LinkButton = TryCast(e.Item.FindControl("cmdRenameFile"), LinkButton)
-            If (Not (rename) Is Nothing) Then
+            If Not rename Is Nothing Then
                 rename.ToolTip = Me.LocalizeString("cmdRenameFile.Text")
             End If
             Dim update As LinkButton = TryCast(e.Item.FindControl("cmdUpdateFile"), LinkButton)
-            If (Not (update) Is Nothing) Then
+            If Not update Is Nothing Then
                 update.ToolTip = Me.LocalizeString("cmdUpdateFile.Text")
             End If
             Dim delete As LinkButton = TryCast(e.Item.FindControl("cmdDeleteFile"), LinkButton)
-            If (Not (delete) Is Nothing) Then
+            If Not delete Is Nothing Then
                 delete.ToolTip = Me.LocalizeString("cmdDeleteFile.Text")
             End If
             Dim cmdUnzipFile As LinkButton = TryCast(e.Item.FindControl("cmdUnzipFile"), LinkButton)
-            If (Not (cmdUnzipFile) Is Nothing) Then
+            If Not cmdUnzipFile Is Nothing Then
                 cmdUnzipFile.ToolTip = Me.LocalizeString("cmdUnzipFile.Text")
             End If
             Dim imgUnzipFile As Image = TryCast(e.Item.FindControl("imgUnzipFile"), Image)
-            If (Not (imgUnzipFile) Is Nothing) Then
+            If Not imgUnzipFile Is Nothing Then
                 imgUnzipFile.ImageUrl = Me.GetResPath("unzipfile.gif")
             End If
             Dim imgRenameFile As Image = TryCast(e.Item.FindControl("imgRenameFile"), Image)
-            If (Not (imgRenameFile) Is Nothing) Then
+            If Not imgRenameFile Is Nothing Then
                 imgRenameFile.ImageUrl = Me.GetResPath("renamefile.gif")
             End If
             Dim imgUpdateFile As Image = TryCast(e.Item.FindControl("imgUpdateFile"), Image)
-            If (Not (imgUpdateFile) Is Nothing) Then
+            If Not imgUpdateFile Is Nothing Then
                 imgUpdateFile.ImageUrl = Me.GetResPath("ok.gif")
             End If
             Dim imgCancelFile As Image = TryCast(e.Item.FindControl("imgCancelFile"), Image)
-            If (Not (imgCancelFile) Is Nothing) Then
+            If Not imgCancelFile Is Nothing Then
                 imgCancelFile.ImageUrl = Me.GetResPath("cancelfile.gif")
             End If
             Dim imgDownloadFile As Image = TryCast(e.Item.FindControl("imgDownloadFile"), Image)
-            If (Not (imgDownloadFile) Is Nothing) Then
+            If Not imgDownloadFile Is Nothing Then
                 imgDownloadFile.ImageUrl = GetResPath("downloadFile.png")
                 imgDownloadFile.AlternateText = LocalizeString("imgDownloadFile.Text")
             End If
             Dim imgDeleteFile As Image = TryCast(e.Item.FindControl("imgDeleteFile"), Image)
-            If (Not (imgDeleteFile) Is Nothing) Then
+            If Not imgDeleteFile Is Nothing Then
                 imgDeleteFile.ImageUrl = Me.GetResPath("deletefile.png")
             End If
             cmdUnzipFile.Visible = False

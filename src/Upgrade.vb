@@ -142,8 +142,6 @@ Public Class Upgrade
 
     Private Function GetModuleInfo(ByVal PortalID As Integer, ByVal InnerModuleId As Integer, ByVal InnerTabId As Integer) As ModuleInfo
 
-        Dim objModules As New ArrayList
-
         ' Matches on TabModuleID within the given tab and returns Nothing if no module there
         ' matches.
         For Each m As ModuleInfo In New ModuleController().GetTabModules(InnerTabId).Values

@@ -73,9 +73,7 @@ Public Class Utils
         ' find number of chars to remove from original file path
         TrimLength += 1
         'remove '\'
-        Dim FileName As String = outputPathAndFile
-        ' full path and file name as string 
-        Using objZipOutputStream As New ZipOutputStream(File.Create(FileName))
+        Using objZipOutputStream As New ZipOutputStream(File.Create(outputPathAndFile))
 
             ' create zip stream 
             If password IsNot Nothing AndAlso Not [String].Equals(password, [String].Empty) Then
@@ -346,7 +344,6 @@ Public Class Utils
         Dim data As Byte() = System.Text.Encoding.UTF8.GetBytes(strData)
 
         Dim result As Byte() = md5.ComputeHash(data)
-        md5 = Nothing
 
         Return ByteArrayToString(result)
     End Function
@@ -381,13 +378,13 @@ Public Class Utils
             Return bytes.ToString() & " B"
 
         ElseIf bytes >= kilobyte AndAlso bytes < megabyte Then
-            Return Math.Round(CDbl(bytes / kilobyte), 2).ToString() & " KB"
+            Return Math.Round(bytes / kilobyte, 2).ToString() & " KB"
 
         ElseIf bytes >= megabyte AndAlso bytes < gigabyte Then
-            Return Math.Round(CDbl(bytes / megabyte), 2).ToString() & " MB"
+            Return Math.Round(bytes / megabyte, 2).ToString() & " MB"
 
         ElseIf bytes >= gigabyte AndAlso bytes < terabyte Then
-            Return Math.Round(CDbl(bytes / gigabyte), 2).ToString() & " GB"
+            Return Math.Round(bytes / gigabyte, 2).ToString() & " GB"
 
         ElseIf bytes >= terabyte Then
             Return bytes.ToString() & " TB"

@@ -620,9 +620,6 @@ Public Class View
                         Dim Wmode As String = "opaque"
                         Dim PlayerWidth As String = Width
                         Dim PlayerHeight As String = Height
-                        Dim WrapperID As String = "wrapper-" & ModuleId.ToString & "-" & SlideInfoList(i).ItemId.ToString
-                        Dim PlaceholderID As String = "placeholder-" & ModuleId.ToString & "-" & SlideInfoList(i).ItemId.ToString
-                        Dim PlayerID As String = "player-" & ModuleId.ToString & "-" & SlideInfoList(i).ItemId.ToString
                         Dim MediaPlayerSettingDoc As XmlNode = GetContent(SlideInfoList(i).MediaPlayer, "Settings")
                         ' MediaSource "3" uses MediaURL as written. Any other value prefixes
                         ' the portal home directory. The result is URL-encoded because it
@@ -1055,8 +1052,7 @@ Public Class View
         Try
             objModule = (New ModuleController).GetModule(modId, _tabId).Clone()
         Catch
-            objModule = Nothing
-            Return objModule
+            Return Nothing
         End Try
         ' Null start and end dates are made open-ended.
         If Null.IsNull(objModule.StartDate) Then objModule.StartDate = DateTime.MinValue
@@ -1142,13 +1138,10 @@ Public Class View
     ''' </summary>
     Private Function ProcessIntrotextWH(ByVal Value As String) As String
         If IsNumeric(Value) Then
-            Value = CInt(Value).ToString
-            Return Value
+            Return CInt(Value).ToString
         End If
-        Dim TokenArray As String = "[]"
-        Dim DelimArray() As Char = TokenArray.ToCharArray
         Dim strStringValue As String
-        Dim strArray() As String = Value.Split(DelimArray)
+        Dim strArray() As String = Value.Split("[]".ToCharArray)
         Dim strTempValue As String = strArray(0)
         ' Even i means the next piece is a token, odd i means it is literal text. For
         ' "[WIDTH]-[SIDEBARWIDTH]" with Width 500 and SidebarWidth 200, the pieces are "",

@@ -273,7 +273,7 @@ Namespace UI.Controls
                                                  "jQuery('#" + fileUpload.ClientID + "').uploadify({" + _
                                                  "'uploader': '" + flashFile + "','cancelImg': '" + cancelImage + "',"
 
-                Dim uploadScript As Object = uploadVarsScript + _
+                Dim uploadScript As String = uploadVarsScript + _
                                     "'folder': '" + Folder + "'," + _
                                     "'script': '" + uploadHandler + "'," + _
                                     "'fileExt': '" + FileExt + "'," + _
