@@ -163,14 +163,14 @@ Partial Public Class Configuration
                 Dim propertiesFile = Server.MapPath(ResolveUrl("Templates/" & di.Name & "/Properties.xml"))
                 If (IO.File.Exists(propertiesFile)) Then
                     Try
-                        Dim XmlPpts As New XmlDocument
+                        Dim propDoc As New XmlDocument
                         ' With XmlResolver set to Nothing, the loader does not fetch external DTDs
                         ' or entities referenced by the file. The same setting is used in
                         ' BindFromXML.
-                        XmlPpts.XmlResolver = Nothing
-                        XmlPpts.Load(propertiesFile)
-                        If XmlPpts.OuterXml.Contains("Properties") Then
-                            Dim CurrentNode As XmlNode = XmlPpts.SelectSingleNode("Properties")
+                        propDoc.XmlResolver = Nothing
+                        propDoc.Load(propertiesFile)
+                        If propDoc.OuterXml.Contains("Properties") Then
+                            Dim CurrentNode As XmlNode = propDoc.SelectSingleNode("Properties")
                             ' Categories are listed in the order they are first met while walking
                             ' the folders. A name is added only once, even when many templates
                             ' share it.
@@ -624,11 +624,11 @@ Partial Public Class Configuration
             Dim templatexmlname As String = lblTemplateName.Text
             Dim propertiesFile = Server.MapPath(ResolveUrl("Templates/" & templatexmlname & "/Properties.xml"))
             If (IO.File.Exists(propertiesFile)) Then
-                Dim XmlPpts As New XmlDocument
-                XmlPpts.XmlResolver = Nothing
-                XmlPpts.Load(propertiesFile)
-                If XmlPpts.OuterXml.Contains("Properties") Then
-                    Dim CurrentNode As XmlNode = XmlPpts.SelectSingleNode("Properties")
+                Dim propDoc As New XmlDocument
+                propDoc.XmlResolver = Nothing
+                propDoc.Load(propertiesFile)
+                If propDoc.OuterXml.Contains("Properties") Then
+                    Dim CurrentNode As XmlNode = propDoc.SelectSingleNode("Properties")
                     ' Properties.xml spells width and height in lower case, unlike the stored
                     ' settings. XPath names are case-sensitive, so these two must stay lower case
                     ' here. Empty elements are skipped, so a template can leave a field at its

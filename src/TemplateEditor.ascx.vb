@@ -208,18 +208,18 @@ Partial Class TemplateEditor
 
     Private Sub CopyFiles(ByVal fCut As Boolean)
         Try
-            Dim cbl As CheckBox
-            Dim lbl As Label
-            Dim dr As DataGridItem
+            Dim chkbox As CheckBox
+            Dim lblFileName As Label
+            Dim objGrid As DataGridItem
             Dim objHashtable As New Hashtable
             Dim objValue As String
-            For Each dr In gridFileManager.Items
-                cbl = TryCast(dr.FindControl("chkChecked"), CheckBox)
-                If Not cbl Is Nothing Then
-                    If cbl.Checked = True Then
-                        lbl = TryCast(dr.FindControl("lblFileName"), Label)
+            For Each objGrid In gridFileManager.Items
+                chkbox = TryCast(objGrid.FindControl("chkChecked"), CheckBox)
+                If Not chkbox Is Nothing Then
+                    If chkbox.Checked = True Then
+                        lblFileName = TryCast(objGrid.FindControl("lblFileName"), Label)
                         objValue = "1"
-                        objHashtable.Add(Path.Combine(GetTemplatePhysicalPath(TemplateName), lbl.Text), objValue)
+                        objHashtable.Add(Path.Combine(GetTemplatePhysicalPath(TemplateName), lblFileName.Text), objValue)
                     End If
                 End If
             Next
@@ -507,8 +507,8 @@ Partial Class TemplateEditor
 
     Private Sub gridFileManager_DeleteCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridFileManager.DeleteCommand
         Try
-            Dim filepath As Label = TryCast(e.Item.FindControl("lblFileName"), Label)
-            System.IO.File.Delete(Path.Combine(Me.GetTemplatePhysicalPath(TemplateName), filepath.Text))
+            Dim lblFileName As Label = TryCast(e.Item.FindControl("lblFileName"), Label)
+            System.IO.File.Delete(Path.Combine(Me.GetTemplatePhysicalPath(TemplateName), lblFileName.Text))
             gridFileManager.CurrentPageIndex = 0
         Catch exc As Exception
             lblError.Text = exc.Message
@@ -517,13 +517,13 @@ Partial Class TemplateEditor
     End Sub
 
     Protected Sub gridFileManager_EditCommand(ByVal source As System.Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles gridFileManager.EditCommand
-        Dim filepath As Label = TryCast(e.Item.FindControl("lblFileName"), Label)
-        If filepath.Text.Trim.Length = 0 Then
+        Dim lblFileName As Label = TryCast(e.Item.FindControl("lblFileName"), Label)
+        If lblFileName.Text.Trim.Length = 0 Then
             gridFileManager.EditItemIndex = -1
         Else
             gridFileManager.SelectedIndex = e.Item.ItemIndex
             gridFileManager.EditItemIndex = e.Item.ItemIndex
-            ViewState("Slider_LastEditFileName") = filepath.Text
+            ViewState("Slider_LastEditFileName") = lblFileName.Text
 
             BindGrid()
             gridFileManager.EditItemIndex = e.Item.ItemIndex
@@ -542,8 +542,8 @@ Partial Class TemplateEditor
         Dim strCurrentName As String = String.Empty
         Dim strCurrentFilePath As String = String.Empty
         If (e.Item.ItemType = ListItemType.SelectedItem) Then
-            Dim filename As Label = TryCast(e.Item.FindControl("lblFileName"), Label)
-            strCurrentName = filename.Text
+            Dim lblFileName As Label = TryCast(e.Item.FindControl("lblFileName"), Label)
+            strCurrentName = lblFileName.Text
         ElseIf (e.Item.ItemType = ListItemType.EditItem) Then
             Dim txtEditFileName As TextBox = TryCast(e.Item.FindControl("txtEditName"), TextBox)
             strCurrentName = txtEditFileName.Text

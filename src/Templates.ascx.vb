@@ -227,11 +227,11 @@ Partial Public Class Templates
     ''' the template name. Absent or empty properties keep the module's current values.
     ''' </summary>
     Private Sub ApplyTemplate(ByVal TemplateName As String)
-        Dim ppath = Server.MapPath(ResolveUrl("Templates/" & TemplateName & "/Properties.xml"))
-        If IO.File.Exists(ppath) Then
+        Dim propertiesPath = Server.MapPath(ResolveUrl("Templates/" & TemplateName & "/Properties.xml"))
+        If IO.File.Exists(propertiesPath) Then
             Dim objDoc As New XmlDocument
             objDoc.XmlResolver = Nothing
-            objDoc.Load(ppath)
+            objDoc.Load(propertiesPath)
             If objDoc.OuterXml.Contains("Properties") Then
                 Dim nodeProperties As XmlNode
                 nodeProperties = objDoc.SelectSingleNode("Properties")
@@ -240,13 +240,13 @@ Partial Public Class Templates
                 If Not objSliderSettings Is Nothing Then
                     Dim settings As String = objSliderSettings.Settings
                     If settings.Contains("Settings") Then
-                        Dim objsDoc As New XmlDocument
+                        Dim objSettingsDoc As New XmlDocument
                         Dim nodeSettings As XmlNode
-                        objsDoc.LoadXml(settings)
+                        objSettingsDoc.LoadXml(settings)
                         ' The stored settings must already contain each target element,
                         ' because assigning to a missing one throws. With no Try here, an
                         ' exception reaches the ItemCommand catch and skips the rebind.
-                        nodeSettings = objsDoc.SelectSingleNode("Settings")
+                        nodeSettings = objSettingsDoc.SelectSingleNode("Settings")
 
                         nodeSettings.SelectSingleNode("Template").InnerText = TemplateName
                         If Not nodeSettings.SelectSingleNode("LastWriteTime") Is Nothing Then nodeSettings.SelectSingleNode("LastWriteTime").InnerText = CStr(Utils.ConvertToUnixTimestamp(DateTime.Now))
@@ -279,7 +279,7 @@ Partial Public Class Templates
 
                         ' The whole settings document is written back in one call, so nothing
                         ' is saved if an earlier step threw.
-                        objSlideController.UpdateSettings(ModuleId, objsDoc.InnerXml)
+                        objSlideController.UpdateSettings(ModuleId, objSettingsDoc.InnerXml)
                     End If
                 End If
             End If
